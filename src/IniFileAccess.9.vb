@@ -1,5 +1,7 @@
 Partial Public Class IniFileAccess
 
+    Dim Gebauede As New List(Of String)
+
     Function Anlage_Einlesen(ByVal AnlagenName As String, ByVal Segment As String, ByVal ID As Integer) As List(Of String)
 
         'Segment = Anlagensegment bzw Fahrzeugordner

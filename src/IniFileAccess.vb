@@ -7,20 +7,20 @@ Partial Public Class IniFileAccess
     ''' passes all strings as ANSI.
     ''' </summary>
     Private Declare Function GetPrivateProfileString Lib "kernel32" _
-    Alias "GetPrivateProfileStringA" (ByVal lpApplicationName As String, _
-    ByVal lpSchlüsselName As String, _
-    ByVal lpDefault As String, _
+    Alias "GetPrivateProfileStringA" (<MarshalAs(UnmanagedType.LPStr)> ByVal lpApplicationName As String, _
+    <MarshalAs(UnmanagedType.LPStr)> ByVal lpSchlüsselName As String, _
+    <MarshalAs(UnmanagedType.LPStr)> ByVal lpDefault As String, _
     ByVal lpReturnedString As String, _
     ByVal nSize As Integer, _
-    ByVal lpFileName As String) _
+    <MarshalAs(UnmanagedType.LPStr)> ByVal lpFileName As String) _
     As Integer
 
 
     Public Declare Function WritePrivateProfileString Lib "kernel32" _
-    Alias "WritePrivateProfileStringA" (ByVal lpApplicationName As String, _
-    ByVal lpKeyName As String, _
-    ByVal lpString As String, _
-    ByVal lpFileName As String) _
+    Alias "WritePrivateProfileStringA" (<MarshalAs(UnmanagedType.LPStr)> ByVal lpApplicationName As String, _
+    <MarshalAs(UnmanagedType.LPStr)> ByVal lpKeyName As String, _
+    <MarshalAs(UnmanagedType.LPStr)> ByVal lpString As String, _
+    <MarshalAs(UnmanagedType.LPStr)> ByVal lpFileName As String) _
     As Integer
 
 
