@@ -244,7 +244,7 @@ Partial Public Class IniFileAccess
                     _temp_Value = New String("#", 116)
                     _temp_Int = 0
                     Res = Woher.GetEEPAxisInfo(i, _temp_Value, _temp_Int)
-                    If Not _temp_Value.StartsWith(Chr(0)) Then
+                    If Not _temp_Value.StartsWith(Chr(0), StringComparison.Ordinal) Then
                         _temp_Value = _temp_Value.Replace(Chr(0) & "#", "")
                         ' This also removes any "#" that is part of a real name.
                         _temp_Value = _temp_Value.Replace("#", "")
@@ -280,7 +280,7 @@ Partial Public Class IniFileAccess
                         Catch
                             Exit For
                         End Try
-                        If Not axisname.StartsWith(Chr(0)) Then
+                        If Not axisname.StartsWith(Chr(0), StringComparison.Ordinal) Then
                             axisname = axisname.Replace(Chr(0) & "#", "")
                             axisname = axisname.Replace("#", "")
                             ' Names starting with "_" or "Basis" are skipped, but the scan goes
