@@ -423,9 +423,7 @@ Partial Public Class IniFileAccess
                 ' The resource folder is set before the user values here, so unlike versions 11
                 ' and 12 it is filled even when no user hive holds the settings key.
                 x.EEP_ResPath = x.EEPPath & "\Resourcen"
-                ' Registry value names are not case-sensitive, so "LastANL" reads the same value
-                ' as "LastAnl" in the other versions.
-                x.LetzteAnlage = RegistryKey_EEP13L.GetValue("LastANL").ToString()
+                x.LetzteAnlage = RegistryKey_EEP13L.GetValue("LastAnl").ToString()
                 x.FensterFrei = CBool(RegistryKey_EEP13L.GetValue("CtrlWindow").ToString())
                 x.ExTraWert = RegistryKey_EEP13L.GetValue("Scan").ToString()
                 x.EEPSubVersion = CInt(RegistryKey_EEP13L.GetValue("Version", 0))

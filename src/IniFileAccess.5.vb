@@ -58,8 +58,8 @@ Partial Public Class IniFileAccess
             ' gets the default written. A non-numeric stored value throws here, and the empty
             ' Catch ends this branch.
             If K1 = 0 Then
-                ' The Long is stored as decimal text because of RegistryValueKind.String.
-                objRm.SetValue("K1", 5897192658459, RegistryValueKind.String)
+                ' The marker is stored as decimal text, like the N values below.
+                objRm.SetValue("K1", "5897192658459", RegistryValueKind.String)
                 K1 = objRm.GetValue("K1", 0).ToString()
             End If
             ' Mid is 1-based and keeps only the fifth character. For the text "5897192658459" it
@@ -68,7 +68,7 @@ Partial Public Class IniFileAccess
 
             K2 = objRm.GetValue("K2", 0).ToString()
             If K2 = 0 Then
-                objRm.SetValue("K2", 1789842384725, RegistryValueKind.String)
+                objRm.SetValue("K2", "1789842384725", RegistryValueKind.String)
                 K2 = objRm.GetValue("K2", 0).ToString()
             End If
 
@@ -79,7 +79,7 @@ Partial Public Class IniFileAccess
                 ' value. The replacement differs from the default only in the fifth digit, which
                 ' is the digit Mid extracts.
                 If BereitsRegistriert = True Then
-                    objRm.SetValue("K2", 1789242384725, RegistryValueKind.String)
+                    objRm.SetValue("K2", "1789242384725", RegistryValueKind.String)
                 End If
 
 
@@ -127,7 +127,7 @@ Partial Public Class IniFileAccess
 
             K3 = objRm.GetValue("K3", 0).ToString()
             If K3 = 0 Then
-                objRm.SetValue("K3", 4546976713458, RegistryValueKind.String)
+                objRm.SetValue("K3", "4546976713458", RegistryValueKind.String)
                 K3 = objRm.GetValue("K3", 0).ToString()
             End If
 
@@ -137,7 +137,7 @@ Partial Public Class IniFileAccess
             If Version = 3 Then
 
                 If BereitsRegistriert = True Then
-                    objRm.SetValue("K3", 4546376713458, RegistryValueKind.String)
+                    objRm.SetValue("K3", "4546376713458", RegistryValueKind.String)
                 End If
                 K3 = objRm.GetValue("K3", 0).ToString()
                 K3 = Mid(K3, 5, 1)
@@ -168,14 +168,14 @@ Partial Public Class IniFileAccess
 
             K4 = objRm.GetValue("K4", 0).ToString()
             If K4 = 0 Then
-                objRm.SetValue("K4", 6451765113574, RegistryValueKind.String)
+                objRm.SetValue("K4", "6451765113574", RegistryValueKind.String)
                 K4 = objRm.GetValue("K4", 0).ToString()
             End If
 
             If Version = 4 Then
 
                 If BereitsRegistriert = True Then
-                    objRm.SetValue("K4", 6451465113574, RegistryValueKind.String)
+                    objRm.SetValue("K4", "6451465113574", RegistryValueKind.String)
                 End If
 
 
@@ -209,7 +209,7 @@ Partial Public Class IniFileAccess
             K5 = objRm.GetValue("K5", 0).ToString()
             If K5 = 0 Then
 
-                objRm.SetValue("K5", 8412321412452, RegistryValueKind.String)
+                objRm.SetValue("K5", "8412321412452", RegistryValueKind.String)
                 K5 = objRm.GetValue("K5", 0).ToString()
 
             End If
@@ -218,7 +218,7 @@ Partial Public Class IniFileAccess
             If Version = 5 Then
 
                 If BereitsRegistriert = True Then
-                    objRm.SetValue("K5", 8412521412452, RegistryValueKind.String)
+                    objRm.SetValue("K5", "8412521412452", RegistryValueKind.String)
                 End If
 
                 K5 = objRm.GetValue("K5", 0).ToString()
@@ -251,7 +251,7 @@ Partial Public Class IniFileAccess
 
             K6 = objRm.GetValue("K6", 0).ToString()
             If K6 = 0 Then
-                objRm.SetValue("K6", 4512445195135, RegistryValueKind.String)
+                objRm.SetValue("K6", "4512445195135", RegistryValueKind.String)
                 K6 = objRm.GetValue("K6", 0).ToString()
             End If
 
@@ -259,7 +259,7 @@ Partial Public Class IniFileAccess
             If Version = 6 Then
 
                 If BereitsRegistriert = True Then
-                    objRm.SetValue("K6", 4512645195135, RegistryValueKind.String)
+                    objRm.SetValue("K6", "4512645195135", RegistryValueKind.String)
                 End If
 
 
@@ -294,7 +294,7 @@ Partial Public Class IniFileAccess
             K7 = objRm.GetValue("K7", 0).ToString()
             If K7 = 0 Then
 
-                objRm.SetValue("K7", 1942165742313, RegistryValueKind.String)
+                objRm.SetValue("K7", "1942165742313", RegistryValueKind.String)
                 K7 = objRm.GetValue("K7", 0).ToString()
 
             End If
@@ -302,7 +302,7 @@ Partial Public Class IniFileAccess
             If Version = 7 Then
 
                 If BereitsRegistriert = True Then
-                    objRm.SetValue("K7", 1942765742313, RegistryValueKind.String)
+                    objRm.SetValue("K7", "1942765742313", RegistryValueKind.String)
                 End If
 
                 K7 = objRm.GetValue("K7", 0).ToString()
@@ -338,7 +338,7 @@ Partial Public Class IniFileAccess
             K8 = objRm.GetValue("K8", 0).ToString()
             If K8 = 0 Then
 
-                objRm.SetValue("K8", 94522154621090, RegistryValueKind.String)
+                objRm.SetValue("K8", "94522154621090", RegistryValueKind.String)
                 K8 = objRm.GetValue("K8", 0).ToString()
 
             End If
@@ -346,7 +346,7 @@ Partial Public Class IniFileAccess
             If Version = 8 Then
 
                 If BereitsRegistriert = True Then
-                    objRm.SetValue("K8", 94528154621090, RegistryValueKind.String)
+                    objRm.SetValue("K8", "94528154621090", RegistryValueKind.String)
                 End If
 
                 K8 = objRm.GetValue("K8", 0).ToString()
@@ -380,7 +380,7 @@ Partial Public Class IniFileAccess
             K9 = objRm.GetValue("K9", 0).ToString()
             If K9 = 0 Then
 
-                objRm.SetValue("K9", 65842154154534, RegistryValueKind.String)
+                objRm.SetValue("K9", "65842154154534", RegistryValueKind.String)
                 K9 = objRm.GetValue("K9", 0).ToString()
 
             End If
@@ -388,7 +388,7 @@ Partial Public Class IniFileAccess
             If Version = 9 Then
 
                 If BereitsRegistriert = True Then
-                    objRm.SetValue("K9", 65849154154534, RegistryValueKind.String)
+                    objRm.SetValue("K9", "65849154154534", RegistryValueKind.String)
                 End If
 
                 K9 = objRm.GetValue("K9", 0).ToString()
@@ -423,7 +423,7 @@ Partial Public Class IniFileAccess
             K10 = objRm.GetValue("K10", 0).ToString()
             If K10 = 0 Then
 
-                objRm.SetValue("K10", 98520216543521, RegistryValueKind.String)
+                objRm.SetValue("K10", "98520216543521", RegistryValueKind.String)
                 K10 = objRm.GetValue("K10", 0).ToString()
 
             End If
@@ -434,7 +434,7 @@ Partial Public Class IniFileAccess
             If Version = 10 Then
 
                 If BereitsRegistriert = True Then
-                    objRm.SetValue("K10", 98521016543521, RegistryValueKind.String)
+                    objRm.SetValue("K10", "98521016543521", RegistryValueKind.String)
                 End If
 
                 K10 = objRm.GetValue("K10", 0).ToString()
@@ -494,14 +494,14 @@ Partial Public Class IniFileAccess
 
             K1 = objRm.GetValue("K1", 0).ToString()
             If K1 = 0 Then
-                objRm.SetValue("K1", 5897192658459, RegistryValueKind.String)
+                objRm.SetValue("K1", "5897192658459", RegistryValueKind.String)
                 K1 = objRm.GetValue("K1", 0).ToString()
             End If
             K1 = Mid(K1, 5, 1)
 
             K2 = objRm.GetValue("K2", 0).ToString()
             If K2 = 0 Then
-                objRm.SetValue("K2", 1789842384725, RegistryValueKind.String)
+                objRm.SetValue("K2", "1789842384725", RegistryValueKind.String)
                 K2 = objRm.GetValue("K2", 0).ToString()
             End If
 
@@ -509,7 +509,7 @@ Partial Public Class IniFileAccess
             If Version = 2 Then
 
                 If BereitsRegistriert = True Then
-                    objRm.SetValue("K2", 1789242384725, RegistryValueKind.String)
+                    objRm.SetValue("K2", "1789242384725", RegistryValueKind.String)
                 End If
 
 
@@ -545,7 +545,7 @@ Partial Public Class IniFileAccess
 
             K3 = objRm.GetValue("K3", 0).ToString()
             If K3 = 0 Then
-                objRm.SetValue("K3", 4546976713458, RegistryValueKind.String)
+                objRm.SetValue("K3", "4546976713458", RegistryValueKind.String)
                 K3 = objRm.GetValue("K3", 0).ToString()
             End If
 
@@ -553,7 +553,7 @@ Partial Public Class IniFileAccess
             If Version = 3 Then
 
                 If BereitsRegistriert = True Then
-                    objRm.SetValue("K3", 4546376713458, RegistryValueKind.String)
+                    objRm.SetValue("K3", "4546376713458", RegistryValueKind.String)
                 End If
 
                 K3 = objRm.GetValue("K3", 0).ToString()
@@ -587,14 +587,14 @@ Partial Public Class IniFileAccess
 
             K4 = objRm.GetValue("K4", 0).ToString()
             If K4 = 0 Then
-                objRm.SetValue("K4", 6451765113574, RegistryValueKind.String)
+                objRm.SetValue("K4", "6451765113574", RegistryValueKind.String)
                 K4 = objRm.GetValue("K4", 0).ToString()
             End If
 
             If Version = 4 Then
 
                 If BereitsRegistriert = True Then
-                    objRm.SetValue("K4", 6451465113574, RegistryValueKind.String)
+                    objRm.SetValue("K4", "6451465113574", RegistryValueKind.String)
                 End If
 
 
@@ -629,7 +629,7 @@ Partial Public Class IniFileAccess
             K5 = objRm.GetValue("K5", 0).ToString()
             If K5 = 0 Then
 
-                objRm.SetValue("K5", 8412321412452, RegistryValueKind.String)
+                objRm.SetValue("K5", "8412321412452", RegistryValueKind.String)
                 K5 = objRm.GetValue("K5", 0).ToString()
 
             End If
@@ -638,7 +638,7 @@ Partial Public Class IniFileAccess
             If Version = 5 Then
 
                 If BereitsRegistriert = True Then
-                    objRm.SetValue("K5", 8412521412452, RegistryValueKind.String)
+                    objRm.SetValue("K5", "8412521412452", RegistryValueKind.String)
                 End If
 
                 K5 = objRm.GetValue("K5", 0).ToString()
@@ -671,7 +671,7 @@ Partial Public Class IniFileAccess
 
             K6 = objRm.GetValue("K6", 0).ToString()
             If K6 = 0 Then
-                objRm.SetValue("K6", 4512445195135, RegistryValueKind.String)
+                objRm.SetValue("K6", "4512445195135", RegistryValueKind.String)
                 K6 = objRm.GetValue("K6", 0).ToString()
             End If
 
@@ -679,7 +679,7 @@ Partial Public Class IniFileAccess
             If Version = 6 Then
 
                 If BereitsRegistriert = True Then
-                    objRm.SetValue("K6", 4512645195135, RegistryValueKind.String)
+                    objRm.SetValue("K6", "4512645195135", RegistryValueKind.String)
                 End If
 
                 K6 = objRm.GetValue("K6", 0).ToString()
@@ -712,7 +712,7 @@ Partial Public Class IniFileAccess
             K7 = objRm.GetValue("K7", 0).ToString()
             If K7 = 0 Then
 
-                objRm.SetValue("K7", 1942165742313, RegistryValueKind.String)
+                objRm.SetValue("K7", "1942165742313", RegistryValueKind.String)
                 K7 = objRm.GetValue("K7", 0).ToString()
 
             End If
@@ -720,7 +720,7 @@ Partial Public Class IniFileAccess
             If Version = 7 Then
 
                 If BereitsRegistriert = True Then
-                    objRm.SetValue("K7", 1942765742313, RegistryValueKind.String)
+                    objRm.SetValue("K7", "1942765742313", RegistryValueKind.String)
                 End If
 
                 K7 = objRm.GetValue("K7", 0).ToString()
@@ -755,7 +755,7 @@ Partial Public Class IniFileAccess
             K8 = objRm.GetValue("K8", 0).ToString()
             If K8 = 0 Then
 
-                objRm.SetValue("K8", 94522154621090, RegistryValueKind.String)
+                objRm.SetValue("K8", "94522154621090", RegistryValueKind.String)
                 K8 = objRm.GetValue("K8", 0).ToString()
 
             End If
@@ -763,7 +763,7 @@ Partial Public Class IniFileAccess
             If Version = 8 Then
 
                 If BereitsRegistriert = True Then
-                    objRm.SetValue("K8", 94528154621090, RegistryValueKind.String)
+                    objRm.SetValue("K8", "94528154621090", RegistryValueKind.String)
                 End If
 
                 K8 = objRm.GetValue("K8", 0).ToString()
@@ -797,7 +797,7 @@ Partial Public Class IniFileAccess
             K9 = objRm.GetValue("K9", 0).ToString()
             If K9 = 0 Then
 
-                objRm.SetValue("K9", 65842154154534, RegistryValueKind.String)
+                objRm.SetValue("K9", "65842154154534", RegistryValueKind.String)
                 K9 = objRm.GetValue("K9", 0).ToString()
 
             End If
@@ -805,7 +805,7 @@ Partial Public Class IniFileAccess
             If Version = 9 Then
 
                 If BereitsRegistriert = True Then
-                    objRm.SetValue("K9", 65849154154534, RegistryValueKind.String)
+                    objRm.SetValue("K9", "65849154154534", RegistryValueKind.String)
                 End If
 
                 K9 = objRm.GetValue("K9", 0).ToString()
@@ -839,7 +839,7 @@ Partial Public Class IniFileAccess
             K10 = objRm.GetValue("K10", 0).ToString()
             If K10 = 0 Then
 
-                objRm.SetValue("K10", 98520216543521, RegistryValueKind.String)
+                objRm.SetValue("K10", "98520216543521", RegistryValueKind.String)
                 K10 = objRm.GetValue("K10", 0).ToString()
 
             End If
@@ -847,7 +847,7 @@ Partial Public Class IniFileAccess
             If Version = 10 Then
 
                 If BereitsRegistriert = True Then
-                    objRm.SetValue("K10", 98521016543521, RegistryValueKind.String)
+                    objRm.SetValue("K10", "98521016543521", RegistryValueKind.String)
                 End If
 
                 K10 = objRm.GetValue("K10", 0).ToString()
