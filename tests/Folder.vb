@@ -5,6 +5,7 @@ Public Class Folder
     Implements IDisposable
 
     Public ReadOnly Path As String = IO.Path.Combine(IO.Path.GetTempPath(), "myfunc-" & Guid.NewGuid().ToString("N"))
+    Private ReadOnly WorkingFolder As String = Environment.CurrentDirectory
 
     Public Sub New()
         Directory.CreateDirectory(Path)
@@ -18,7 +19,14 @@ Public Class Folder
         Return file
     End Function
 
+    ''' <summary>Makes the folder the working folder until the test ends, for the jobs that
+    ''' upper-case their path: the test lays its files out in upper case below it.</summary>
+    Public Sub Enter()
+        Environment.CurrentDirectory = Path
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
+        Environment.CurrentDirectory = WorkingFolder
         Directory.Delete(Path, True)
     End Sub
 End Class
