@@ -412,7 +412,7 @@ Partial Public Class IniFileAccess
             End If
 
         End If
-
+        Return DateiVerschoben
     End Function
     ' übersetzte Kategorien lesen
     Function INF_Lesen(ByVal Suchpfad As String, ByVal Sprache As String) As List(Of String)
@@ -722,15 +722,16 @@ Partial Public Class IniFileAccess
                     End If
                     ' Stored paths are used as LIKE patterns, so "_" and "%" in a path match any
                     ' character. SQLite LIKE also ignores ASCII case.
+                    DB_Command.CommandText = "UPDATE DB_KAT SET sbPfad = @Wert WHERE sPath LIKE @Pfad"
+                    DB_Command.Parameters.Clear()
+                    ' IniName comes from the path as read, before the umlaut replacement. The row is
+                    ' found by its stored path, so sbPfad is set before sPath changes.
+                    DB_Command.Parameters.AddWithValue("@Wert", IniName)
+                    DB_Command.Parameters.AddWithValue("@Pfad", Dummy)
+                    DB_Command.ExecuteNonQuery()
                     DB_Command.CommandText = "UPDATE DB_KAT SET sPath = @Wert WHERE sPath LIKE @Pfad"
                     DB_Command.Parameters.Clear()
                     DB_Command.Parameters.AddWithValue("@Wert", MD(1))
-                    DB_Command.Parameters.AddWithValue("@Pfad", Dummy)
-                    DB_Command.ExecuteNonQuery()
-                    DB_Command.CommandText = "UPDATE DB_KAT SET sbPfad = @Wert WHERE sPath LIKE @Pfad"
-                    DB_Command.Parameters.Clear()
-                    ' IniName comes from the path as read, before the umlaut replacement.
-                    DB_Command.Parameters.AddWithValue("@Wert", IniName)
                     DB_Command.Parameters.AddWithValue("@Pfad", Dummy)
                     DB_Command.ExecuteNonQuery()
                     ' MD(1) goes back to the stored path, so the lookups below use the path as

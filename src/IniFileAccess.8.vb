@@ -306,7 +306,7 @@ Partial Public Class IniFileAccess
 
     Public Function GetAsci(ByVal Test As String) As String
         Dim Rückgabe As Integer
-        Rückgabe = 0
+        Rückgabe = Asc(Test)
         Return CStr(Rückgabe)
     End Function
 
