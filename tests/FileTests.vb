@@ -2,46 +2,30 @@
 Public Class FileTests
     Private ReadOnly Ini As New MyFunc.IniFileAccess
 
-    ''' <summary>An unpacked model with its INI, and the resource copy where one is given.</summary>
-    Private Shared Sub Models(dir As Folder, unpackedDate As Date, resourceDate As Date?)
-        dir.Enter()
-        dir.Write("RESOURCEN.UNP/LOKS/LOK.INI", "neu")
-        IO.File.SetLastWriteTime(dir.Write("RESOURCEN.UNP/LOKS/LOK.3DM", "neu"), unpackedDate)
-        If resourceDate Is Nothing Then Return
-        dir.Write("RESOURCEN/LOKS/LOK.INI", "alt")
-        IO.File.SetLastWriteTime(dir.Write("RESOURCEN/LOKS/LOK.3DM", "alt"), resourceDate.Value)
-    End Sub
-
     Private Shared Function Content(dir As Folder, name As String) As String
         Dim file = IO.Path.Combine(dir.Path, name)
         Return If(IO.File.Exists(file), IO.File.ReadAllText(file).Trim(), "-")
     End Function
 
-    <Fact>
-    Public Sub DateiVerschieben_MovesModelAndIniOverAnOlderResourceCopy()
+    ''' <summary>An older resource copy is replaced, a newer one stays while the INI moves all the
+    ''' same, and without a resource copy both move and the answer is False.</summary>
+    <Theory>
+    <InlineData(2010, 2000, True, "neu neu - -")>
+    <InlineData(2000, 2010, True, "alt neu neu -")>
+    <InlineData(2000, 0, False, "neu neu - -")>
+    Public Sub DateiVerschieben_MovesTheIniAndTheModelOverAnOlderResourceCopy(unpacked As Integer, resource As Integer, existed As Boolean, expected As String)
         Using dir As New Folder
-            Models(dir, New Date(2010, 1, 1), New Date(2000, 1, 1))
-            Assert.True(Ini.DateiVerschieben(".\RESOURCEN.UNP\LOKS\LOK.3DM"))
-            Assert.Equal({"neu", "neu", "-", "-"}, {"RESOURCEN/LOKS/LOK.3DM", "RESOURCEN/LOKS/LOK.INI", "RESOURCEN.UNP/LOKS/LOK.3DM", "RESOURCEN.UNP/LOKS/LOK.INI"}.Select(Function(f) Content(dir, f)))
-        End Using
-    End Sub
-
-    <Fact>
-    Public Sub DateiVerschieben_KeepsANewerResourceCopyButMovesTheIni()
-        Using dir As New Folder
-            Models(dir, New Date(2000, 1, 1), New Date(2010, 1, 1))
-            Assert.True(Ini.DateiVerschieben(".\RESOURCEN.UNP\LOKS\LOK.3DM"))
-            Assert.Equal({"alt", "neu", "neu", "-"}, {"RESOURCEN/LOKS/LOK.3DM", "RESOURCEN/LOKS/LOK.INI", "RESOURCEN.UNP/LOKS/LOK.3DM", "RESOURCEN.UNP/LOKS/LOK.INI"}.Select(Function(f) Content(dir, f)))
-        End Using
-    End Sub
-
-    <Fact>
-    Public Sub DateiVerschieben_AnswersFalseAndMovesWhenTheResourcesLackTheModel()
-        Using dir As New Folder
-            Models(dir, New Date(2000, 1, 1), Nothing)
+            dir.Enter()
+            dir.Write("RESOURCEN.UNP/LOKS/LOK.INI", "neu")
+            IO.File.SetLastWriteTime(dir.Write("RESOURCEN.UNP/LOKS/LOK.3DM", "neu"), New Date(unpacked, 1, 1))
             Directory.CreateDirectory(IO.Path.Combine(dir.Path, "RESOURCEN/LOKS"))
-            Assert.False(Ini.DateiVerschieben(".\RESOURCEN.UNP\LOKS\LOK.3DM"))
-            Assert.Equal({"neu", "neu", "-"}, {"RESOURCEN/LOKS/LOK.3DM", "RESOURCEN/LOKS/LOK.INI", "RESOURCEN.UNP/LOKS/LOK.3DM"}.Select(Function(f) Content(dir, f)))
+            If resource > 0 Then
+                dir.Write("RESOURCEN/LOKS/LOK.INI", "alt")
+                IO.File.SetLastWriteTime(dir.Write("RESOURCEN/LOKS/LOK.3DM", "alt"), New Date(resource, 1, 1))
+            End If
+            Assert.Equal(existed, Ini.DateiVerschieben(".\RESOURCEN.UNP\LOKS\LOK.3DM"))
+            Dim files = {"RESOURCEN/LOKS/LOK.3DM", "RESOURCEN/LOKS/LOK.INI", "RESOURCEN.UNP/LOKS/LOK.3DM", "RESOURCEN.UNP/LOKS/LOK.INI"}
+            Assert.Equal(expected, String.Join(" ", files.Select(Function(f) Content(dir, f))))
         End Using
     End Sub
 
