@@ -10,7 +10,7 @@
 /* Where a section and a key stand in a file; -1 where they don't. */
 typedef struct {
     long section, section_end, append_at; /* header start, next header start, after last entry */
-    long key, key_end, key_line_end;      /* line start, end before CR/LF, end after LF */
+    long key, value, key_end, key_line_end; /* line start, after '=', end before CR/LF, end after LF */
 } Place;
 
 static FILE *open_file(const char *name, const char *mode)
@@ -53,7 +53,7 @@ static int same(const char *buf, long s, long e, const char *name)
 /* Finds [section] and, when key is given, key= inside it, case-insensitively. */
 static Place find(const char *buf, long len, const char *section, const char *key)
 {
-    Place p = {-1, -1, -1, -1, -1, -1};
+    Place p = {-1, -1, -1, -1, -1, -1, -1};
     long ls = 0;
     while (ls < len) {
         long le = ls;
@@ -74,6 +74,7 @@ static Place find(const char *buf, long len, const char *section, const char *ke
             trim(buf, &ks, &kend);
             if (key && p.key < 0 && ke < e && same(buf, ks, kend, key)) {
                 p.key = ls;
+                p.value = ke + 1;
                 p.key_end = (le > ls && buf[le - 1] == '\r') ? le - 1 : le;
                 p.key_line_end = next;
             }
@@ -94,9 +95,7 @@ int GetPrivateProfileStringA(const char *lpAppName, const char *lpKeyName, const
     if (buf) {
         Place p = find(buf, len, lpAppName, lpKeyName);
         if (p.key >= 0) {
-            long s = p.key, e = p.key_end;
-            while (buf[s] != '=') s++;
-            s++;
+            long s = p.value, e = p.key_end;
             trim(buf, &s, &e);
             if (e - s >= 2 && buf[s] == '"' && buf[e - 1] == '"') { s++; e--; }
             src = buf + s;
