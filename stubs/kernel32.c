@@ -1,7 +1,10 @@
 /* Stand-in for the Windows profile API of kernel32.dll, which can't be had off Windows:
    GetPrivateProfileStringA and WritePrivateProfileStringA on INI/INF files, built by the
-   build as libkernel32.so beside the assemblies that declare them. Nothing else of kernel32. */
+   build as libkernel32.so beside the assemblies that declare them. Nothing else of kernel32.
+   Like Windows' ANSI API, it keeps the files' text in Windows-1252. Mono passes and reads back
+   the strings as UTF-8, so they are converted on the way in and out. */
 #include <ctype.h>
+#include <iconv.h>
 #include <stdio.h>
 #include <stdlib.h>
 #include <string.h>
@@ -12,6 +15,29 @@ typedef struct {
     long section, section_end, append_at; /* header start, next header start, after last entry */
     long key, value, key_end, key_line_end; /* line start, after '=', end before CR/LF, end after LF */
 } Place;
+
+/* Converts len bytes at in from one code to another into out, whole characters only and at
+   most size - 1 bytes, then a NUL; returns how many bytes of in it took. */
+static long convert(const char *to, const char *from, const char *in, long len, char *out, long size)
+{
+    char *ip = (char *)in, *op = out;
+    size_t il = len, ol = size - 1;
+    iconv_t cd = iconv_open(to, from);
+    iconv(cd, &ip, &il, &op, &ol);
+    iconv_close(cd);
+    *op = 0;
+    return len - (long)il;
+}
+
+/* The string in Windows-1252 as a new copy; NULL stays NULL. */
+static char *ansi(const char *s)
+{
+    if (!s) return NULL;
+    long len = (long)strlen(s);
+    char *out = malloc(2 * len + 1);
+    convert("CP1252//TRANSLIT", "UTF-8", s, len, out, 2 * len + 1);
+    return out;
+}
 
 static FILE *open_file(const char *name, const char *mode)
 {
@@ -89,11 +115,12 @@ int GetPrivateProfileStringA(const char *lpAppName, const char *lpKeyName, const
                              char *lpReturnedString, int nSize, const char *lpFileName)
 {
     long len, n;
-    const char *src = lpDefault ? lpDefault : "";
+    char *section = ansi(lpAppName), *key = ansi(lpKeyName), *def = ansi(lpDefault);
+    const char *src = def ? def : "";
     char *buf = load(lpFileName, &len);
     n = (long)strlen(src);
     if (buf) {
-        Place p = find(buf, len, lpAppName, lpKeyName);
+        Place p = find(buf, len, section, key);
         if (p.key >= 0) {
             long s = p.value, e = p.key_end;
             trim(buf, &s, &e);
@@ -102,17 +129,17 @@ int GetPrivateProfileStringA(const char *lpAppName, const char *lpKeyName, const
             n = e - s;
         }
     }
-    if (n > nSize - 1) n = nSize > 0 ? nSize - 1 : 0;
-    if (nSize > 0) {
-        memcpy(lpReturnedString, src, n);
-        lpReturnedString[n] = 0;
-    }
+    /* Each Windows-1252 byte is one character: the count of bytes taken is the count returned. */
+    n = nSize > 0 ? convert("UTF-8", "CP1252", src, n, lpReturnedString, nSize) : 0;
     free(buf);
+    free(section);
+    free(key);
+    free(def);
     return (int)n;
 }
 
-int WritePrivateProfileStringA(const char *lpAppName, const char *lpKeyName, const char *lpString,
-                               const char *lpFileName)
+static int write_profile(const char *lpAppName, const char *lpKeyName, const char *lpString,
+                         const char *lpFileName)
 {
     long len, from, to;
     char *buf = load(lpFileName, &len), *text;
@@ -149,5 +176,16 @@ int WritePrivateProfileStringA(const char *lpAppName, const char *lpKeyName, con
     }
     free(buf);
     free(text);
+    return ok;
+}
+
+int WritePrivateProfileStringA(const char *lpAppName, const char *lpKeyName, const char *lpString,
+                               const char *lpFileName)
+{
+    char *section = ansi(lpAppName), *key = ansi(lpKeyName), *value = ansi(lpString);
+    int ok = write_profile(section, key, value, lpFileName);
+    free(section);
+    free(key);
+    free(value);
     return ok;
 }

@@ -112,6 +112,20 @@ Public Class CategoryTests
     End Sub
 
     <Fact>
+    Public Sub UmlautNames_AreReadFoundAndWrittenInWindows1252()
+        Using dir As New Folder
+            Dim file = dir.Write("Gueter.inf", "[Gueter_00]", "Name_GER=Güterzüge", "[Gueter_01]", "Name_GER=Kühlwagen")
+            Assert.Equal({"Güterzüge", "Kühlwagen", "Gueter_"}, Ini.INF_Lesen(file, "DE"))
+            Assert.Equal("Güterzüge-#-Gueter_", Ini.HeaderLesen(file))
+            Assert.Equal("Gueter_01", Ini.INF_Eintrag_Aendern(file, "Gueter.inf", "Kühlwagen groß", 2, "Kühlwagen", "de-DE"))
+            Ini.INF_Schreiben_Einzeln_Wert(file, "Gueter_00", "Name_GER", "Weiß", False)
+            Assert.Equal("Weiß", Ini.INI_Eintrag_Lesen(file, "Gueter_00", "Name_GER"))
+            Assert.Equal({"[Gueter_00]", "Name_GER=""Weiß""", "[Gueter_01]", "Name_GER=""Kühlwagen groß"""}, IO.File.ReadAllLines(file, Text.Encoding.GetEncoding(1252)))
+            Assert.Contains(CByte(&HDF), IO.File.ReadAllBytes(file))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub HeaderSchreiben_WritesTheFourNamesAndIconIntoTheHeaderSection()
         Using dir As New Folder
             Dim file = IO.Path.Combine(dir.Path, "Busse.inf")

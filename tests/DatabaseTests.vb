@@ -35,7 +35,7 @@ Public Class DatabaseTests
             dir.Enter()
             CreateDatabase(dir.Path)
             ' The INI files come first: Mono's path mapping may put the models into their folders.
-            dir.Write("RESOURCEN/IMMOBILIEN/BRUECKE.INI", "[FileInfo]", "Name_GER=Steinbruecke")
+            dir.Write("RESOURCEN/IMMOBILIEN/BRUECKE.INI", "[FileInfo]", "Name_GER=Steinbrücke")
             dir.Write("RESOURCEN/IMMOBILIEN/TURM.INI", "[FileInfo]", "Name_GER=Turm alt")
             dir.Write("RESOURCEN.UNP/IMMOBILIEN/TURM.INI", "[FileInfo]", "Name_GER=Turm neu")
             dir.Write("RESOURCEN/Immobilien/Bruecke.3dm", "")
@@ -47,8 +47,8 @@ Public Class DatabaseTests
             Next
             Ini.UmlauteUmbenennen(dir.Path, ".\RESOURCEN")
             ' The stored path is a LIKE pattern, so the row that differs only in ASCII case is renamed too.
-            Assert.Equal({"Steinbruecke|\Immobilien\Bruecke.3dm|", "Turm neu|\Immobilien\Turm.3dm|", "Müll|\Immobilien\Muell.3dm|",
-                          "Steinbruecke|\IMMOBILIEN\BRUECKE.3dm|", "Fluss|\Immobilien\Fluss.3dm|",
+            Assert.Equal({"Steinbrücke|\Immobilien\Bruecke.3dm|", "Turm neu|\Immobilien\Turm.3dm|", "Müll|\Immobilien\Muell.3dm|",
+                          "Steinbrücke|\IMMOBILIEN\BRUECKE.3dm|", "Fluss|\Immobilien\Fluss.3dm|",
                           "Brücke_HD(GK3)|\Immobilien\Brücke_HD(GK3).3dm|\IMMOBILIEN\BRÃ¼CKE_HD(GK3).INI"},
                          Query(dir.Path, "SELECT sName, sPath, sbPfad FROM DB_KAT ORDER BY rowid"))
         End Using

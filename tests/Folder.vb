@@ -11,11 +11,12 @@ Public Class Folder
         Directory.CreateDirectory(Path)
     End Sub
 
-    ''' <summary>Writes the lines into a file below the folder and returns its full path.</summary>
+    ''' <summary>Writes the lines into a file below the folder in Windows-1252, as the simulator
+    ''' keeps its files, and returns its full path.</summary>
     Public Function Write(name As String, ParamArray lines As String()) As String
         Dim file = IO.Path.Combine(Path, name)
         Directory.CreateDirectory(IO.Path.GetDirectoryName(file))
-        IO.File.WriteAllText(file, String.Join(vbCrLf, lines) & vbCrLf)
+        IO.File.WriteAllText(file, String.Join(vbCrLf, lines) & vbCrLf, Text.Encoding.GetEncoding(1252))
         Return file
     End Function
 
