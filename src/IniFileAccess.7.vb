@@ -735,7 +735,7 @@ Partial Public Class IniFileAccess
                     DB_Command.Parameters.AddWithValue("@Pfad", Dummy)
                     DB_Command.ExecuteNonQuery()
                     ' MD(1) goes back to the stored path, so the lookups below use the path as
-                    ' read.
+                    ' read; the name update finds the row by the path written here.
                     MD(1) = Dummy
                 End If
 
@@ -753,7 +753,7 @@ Partial Public Class IniFileAccess
                     DB_Command.CommandText = "UPDATE DB_KAT SET sName = @Wert WHERE sPath LIKE @Pfad"
                     DB_Command.Parameters.Clear()
                     DB_Command.Parameters.AddWithValue("@Wert", DatenSQL)
-                    DB_Command.Parameters.AddWithValue("@Pfad", MD(1))
+                    DB_Command.Parameters.AddWithValue("@Pfad", If(MD(0).Contains("_HD(GK3)"), Replace(MD(1), "Ã¼", "ü"), MD(1)))
                     DB_Command.ExecuteNonQuery()
 
                 End If

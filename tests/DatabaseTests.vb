@@ -38,9 +38,11 @@ Public Class DatabaseTests
             dir.Write("RESOURCEN/IMMOBILIEN/BRUECKE.INI", "[FileInfo]", "Name_GER=Steinbrücke")
             dir.Write("RESOURCEN/IMMOBILIEN/TURM.INI", "[FileInfo]", "Name_GER=Turm alt")
             dir.Write("RESOURCEN.UNP/IMMOBILIEN/TURM.INI", "[FileInfo]", "Name_GER=Turm neu")
+            dir.Write("RESOURCEN/IMMOBILIEN/BRÜCKE_HD(GK3).INI", "[FileInfo]", "Name_GER=Hochbrücke")
             dir.Write("RESOURCEN/Immobilien/Bruecke.3dm", "")
             dir.Write("RESOURCEN/Immobilien/Turm.3dm", "")
             dir.Write("RESOURCEN.unp/Immobilien/Turm.3dm", "")
+            dir.Write("RESOURCEN/Immobilien/Brücke_HD(GK3).3dm", "")
             For Each row In {"Brücke|\Immobilien\Bruecke.3dm", "Turm 90°|\Immobilien\Turm.3dm", "Müll|\Immobilien\Muell.3dm",
                              "Alt|\IMMOBILIEN\BRUECKE.3dm", "Fluss|\Immobilien\Fluss.3dm", "Brücke_HD(GK3)|\Immobilien\BrÃ¼cke_HD(GK3).3dm"}
                 Query(dir.Path, "INSERT INTO DB_KAT (sName, sPath, sbPfad) VALUES (@0, @1, '')", row.Split("|"c))
@@ -49,7 +51,7 @@ Public Class DatabaseTests
             ' The stored path is a LIKE pattern, so the row that differs only in ASCII case is renamed too.
             Assert.Equal({"Steinbrücke|\Immobilien\Bruecke.3dm|", "Turm neu|\Immobilien\Turm.3dm|", "Müll|\Immobilien\Muell.3dm|",
                           "Steinbrücke|\IMMOBILIEN\BRUECKE.3dm|", "Fluss|\Immobilien\Fluss.3dm|",
-                          "Brücke_HD(GK3)|\Immobilien\Brücke_HD(GK3).3dm|\IMMOBILIEN\BRÃ¼CKE_HD(GK3).INI"},
+                          "Hochbrücke|\Immobilien\Brücke_HD(GK3).3dm|\IMMOBILIEN\BRÃ¼CKE_HD(GK3).INI"},
                          Query(dir.Path, "SELECT sName, sPath, sbPfad FROM DB_KAT ORDER BY rowid"))
         End Using
     End Sub
