@@ -703,10 +703,13 @@ Partial Public Class IniFileAccess
         Dim MD As String()
         Dim Name As String
         Dim Dummy As String
+        Dim Zeilenpfad As String
         For Each Name In ListNeu
             ' Only names with "ü" or "°" are handled. All other rows stay unchanged.
             If Name.Contains("ü") Or Name.Contains("°") Then
                 MD = Split(Name, "--##--")
+                ' The path the row holds; the name update finds the row by it.
+                Zeilenpfad = MD(1)
                 DatenSQL = Nothing
                 If MD(0).Contains("_HD(GK3)") Then
                     Dummy = MD(1)
@@ -734,8 +737,9 @@ Partial Public Class IniFileAccess
                     DB_Command.Parameters.AddWithValue("@Wert", MD(1))
                     DB_Command.Parameters.AddWithValue("@Pfad", Dummy)
                     DB_Command.ExecuteNonQuery()
+                    Zeilenpfad = MD(1)
                     ' MD(1) goes back to the stored path, so the lookups below use the path as
-                    ' read; the name update finds the row by the path written here.
+                    ' read.
                     MD(1) = Dummy
                 End If
 
@@ -753,7 +757,7 @@ Partial Public Class IniFileAccess
                     DB_Command.CommandText = "UPDATE DB_KAT SET sName = @Wert WHERE sPath LIKE @Pfad"
                     DB_Command.Parameters.Clear()
                     DB_Command.Parameters.AddWithValue("@Wert", DatenSQL)
-                    DB_Command.Parameters.AddWithValue("@Pfad", If(MD(0).Contains("_HD(GK3)"), Replace(MD(1), "Ã¼", "ü"), MD(1)))
+                    DB_Command.Parameters.AddWithValue("@Pfad", Zeilenpfad)
                     DB_Command.ExecuteNonQuery()
 
                 End If
