@@ -35,8 +35,8 @@ Partial Public Class IniFileAccess
             Dim DS1 As Datensatz = Nothing
             Dim D_File_ID_Alt As String
             Dim D_File_ID_Neu As String
-            Dim Nummer_Veraendern_Alt As String = ""
-            Dim Nummer_Veraendern_Neu As String = ""
+            Dim Nummer_Veraendern_Alt As New List(Of String)
+            Dim Nummer_Veraendern_Neu As New List(Of String)
 
             ' Indices are collected after RemoveAt, so they point into the shortened list.
             Dim Nummern_Veraendern As New List(Of Integer)
@@ -56,11 +56,11 @@ Partial Public Class IniFileAccess
                 ' "…06".
                 D_File_ID_Alt = Format(DS_Comp.D_ID, "00")
                 D_File_ID_Neu = Format(DS_Comp.D_ID - 1, "00")
-                Nummer_Veraendern_Alt = DS_Comp.D_FilterSection
+                Nummer_Veraendern_Alt.Add(DS_Comp.D_FilterSection)
                 DS_Comp.D_ID = DS_Comp.D_ID - 1
                 DS_Comp.D_Kompletter_Name = DS_Comp.D_Name & D_File_ID_Neu
                 DS_Comp.D_FilterSection = DS_Comp.D_Name & D_File_ID_Neu
-                Nummer_Veraendern_Neu = DS_Comp.D_FilterSection
+                Nummer_Veraendern_Neu.Add(DS_Comp.D_FilterSection)
                 Datensaetze(Nummer_Aendern) = DS_Comp
             Next
             '---------------------------------------------------
@@ -142,22 +142,25 @@ Partial Public Class IniFileAccess
             Dim DB_Com_Kat As New SQLiteCommand
             DB_Con_Kat.ConnectionString = "Data Source=" & EEP_Kategorie_Pfad & "\Models.db" & ";useutf16encoding = True"
             DB_Con_Kat.Open()
-            DB_Com_Kat = DB_Con_Kat.CreateCommand
+            ' Each renumbered entry in list order. A list read from the file is in ascending order,
+            ' so no row moves twice. LIKE treats % and _ in the old section as wildcards.
+            For k As Integer = 0 To Nummer_Veraendern_Alt.Count - 1
+                DB_Com_Kat = DB_Con_Kat.CreateCommand
 
-            ' Uses only the old and new section of the last renumbered entry. LIKE treats % and _
-            ' in the old section as wildcards.
-            DB_Com_Kat.CommandText = "UPDATE DB_KAT SET sSection = @Neu WHERE sPath LIKE @Alt;"
-            DB_Com_Kat.Parameters.AddWithValue("@Neu", Nummer_Veraendern_Neu)
-            DB_Com_Kat.Parameters.AddWithValue("@Alt", Nummer_Veraendern_Alt)
-            DB_Com_Kat.ExecuteNonQuery()
+                DB_Com_Kat.CommandText = "UPDATE DB_KAT SET sSection = @Neu WHERE sPath LIKE @Alt;"
+                DB_Com_Kat.Parameters.AddWithValue("@Neu", Nummer_Veraendern_Neu(k))
+                DB_Com_Kat.Parameters.AddWithValue("@Alt", Nummer_Veraendern_Alt(k))
+                DB_Com_Kat.ExecuteNonQuery()
 
-            ' A fresh command starts with no parameters, so adding @Neu and @Alt again does not
-            ' clash.
-            DB_Com_Kat = DB_Con_Kat.CreateCommand
-            DB_Com_Kat.CommandText = "UPDATE Models SET sSection = @Neu WHERE sPath LIKE @Alt;"
-            DB_Com_Kat.Parameters.AddWithValue("@Neu", Nummer_Veraendern_Neu)
-            DB_Com_Kat.Parameters.AddWithValue("@Alt", Nummer_Veraendern_Alt)
-            DB_Com_Kat.ExecuteNonQuery()
+                ' A fresh command starts with no parameters, so adding @Neu and @Alt again does not
+                ' clash.
+                DB_Com_Kat = DB_Con_Kat.CreateCommand
+                DB_Com_Kat.CommandText = "UPDATE Models SET sSection = @Neu WHERE sPath LIKE @Alt;"
+                DB_Com_Kat.Parameters.AddWithValue("@Neu", Nummer_Veraendern_Neu(k))
+                DB_Com_Kat.Parameters.AddWithValue("@Alt", Nummer_Veraendern_Alt(k))
+                DB_Com_Kat.ExecuteNonQuery()
+            Next
+            DB_Con_Kat.Close()
             '--------------------------------------------------
 
         Else

@@ -69,22 +69,22 @@ Public Class DatabaseTests
             CreateDatabase(dir.Path)
             Dim file = dir.Write("Trucks.inf", "[Trucks_00]", "Name_GER=alt")
             Dim list As New List(Of MyFunc.IniFileAccess.Datensatz) From {
-                Entry(file, 1, "Kipper"), Entry(dir.Path & "/Busse.inf", 2, "Reisebus"), Entry(file, 2, "Tanker"), Entry(file, 3, "Pritsche", "1", "2")}
+                Entry(file, 1, "Kipper"), Entry(dir.Path & "/Busse.inf", 2, "Reisebus"), Entry(file, 2, "Tanker"), Entry(file, 3, "Pritsche", "1", "2"), Entry(file, 4, "Kran")}
             For Each table In {"DB_KAT", "Models"}
-                Query(dir.Path, $"INSERT INTO {table} (sPath, sSection) VALUES ('Trucks_01', 'Trucks_01'), ('Trucks_03', 'Trucks_03')")
+                Query(dir.Path, $"INSERT INTO {table} (sPath, sSection) VALUES ('Trucks_01', 'Trucks_01'), ('Trucks_03', 'Trucks_03'), ('Trucks_04', 'Trucks_04')")
             Next
             Ini.INI_Neu_Schreiben(file, "X", dir.Path, "Tanker", list)
-            Assert.Equal(4, list.Count)
+            Assert.Equal(5, list.Count)
             Assert.Equal({"[Trucks_00]", "Name_GER=alt"}, IO.File.ReadAllLines(file))
 
             Ini.INI_Neu_Schreiben(file, "L", dir.Path, "Tanker", list)
-            Assert.Equal({"Kipper 1 Trucks_01", "Reisebus 2 Trucks_02", "Pritsche 2 Trucks_02"}, list.Select(Function(d) $"{d.D_Name_GER} {d.D_ID} {d.D_FilterSection}"))
-            Assert.Equal({"Lastwagen", "Kipper", "Pritsche", "Trucks_"}, Ini.INF_Lesen(file, "DE"))
+            Assert.Equal({"Kipper 1 Trucks_01", "Reisebus 2 Trucks_02", "Pritsche 2 Trucks_02", "Kran 3 Trucks_03"}, list.Select(Function(d) $"{d.D_Name_GER} {d.D_ID} {d.D_FilterSection}"))
+            Assert.Equal({"Lastwagen", "Kipper", "Pritsche", "Kran", "Trucks_"}, Ini.INF_Lesen(file, "DE"))
             Assert.Equal({"Pritsche", "Trucks_02", "24", "\Pritsche", ""}, Ini.ScanPath(file, "Trucks_02").Take(5))
             Assert.Equal({"1", "2"}, Ini.INF_Lesen_Einzelnen_Wert(file, 2, "Trucks_", "Icons", False))
             Assert.Equal("5", Ini.INF_Icon_Lesen(file, ""))
             For Each table In {"DB_KAT", "Models"}
-                Assert.Equal({"Trucks_01|Trucks_01", "Trucks_03|Trucks_02"}, Query(dir.Path, $"SELECT sPath, sSection FROM {table} ORDER BY rowid"))
+                Assert.Equal({"Trucks_01|Trucks_01", "Trucks_03|Trucks_02", "Trucks_04|Trucks_03"}, Query(dir.Path, $"SELECT sPath, sSection FROM {table} ORDER BY rowid"))
             Next
         End Using
     End Sub
