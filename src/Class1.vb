@@ -107,12 +107,12 @@ Partial Public Class IniFileAccess
         ModelLODAnzahl = 0
         If LOD2 = 0 Then ModelLOD0 = LOD1
         ' In these single-line Ifs every colon-separated statement after Else belongs to the Else
-        ' branch. A level equal to the one before it, or a zero Lod1, zeroes that level and all
+        ' branch. A level equal to the one before it, or a zero level, zeroes that level and all
         ' later ones.
         If ModelLOD0 <> ModelLOD1 And ModelLOD1 <> 0 Then ModelLODAnzahl += 1 Else ModelLOD1 = 0 : ModelLOD2 = 0 : ModelLOD3 = 0
-        If ModelLOD1 <> ModelLOD2 Then ModelLODAnzahl += 1 Else ModelLOD2 = 0 : ModelLOD3 = 0
-        ' Lod4 is set only when Lod2 and Lod3 differ, otherwise it stays 0.
-        If ModelLOD2 <> ModelLOD3 Then ModelLODAnzahl += 1 : ModelLOD4 = LOD1 - ModelLOD0 - ModelLOD1 - ModelLOD2 - ModelLOD3 Else ModelLOD3 = 0
+        If ModelLOD1 <> ModelLOD2 And ModelLOD2 <> 0 Then ModelLODAnzahl += 1 Else ModelLOD2 = 0 : ModelLOD3 = 0
+        ' Lod4 is set only when Lod3 is set and differs from Lod2, otherwise it stays 0.
+        If ModelLOD2 <> ModelLOD3 And ModelLOD3 <> 0 Then ModelLODAnzahl += 1 : ModelLOD4 = LOD1 - ModelLOD0 - ModelLOD1 - ModelLOD2 - ModelLOD3 Else ModelLOD3 = 0
 
         Dim ModelLOD As New Daten_LOD
         ModelLOD.AnzahlLod = ModelLODAnzahl

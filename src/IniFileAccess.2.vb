@@ -53,8 +53,8 @@ Partial Public Class IniFileAccess
                 ' A zero level-10 value falls back to the level-0 value.
                 If _Lodsection10 = 0 Then __Lodsection10 = _Lodsection0
 
-                ' Each level is kept only if it differs from the level before it. Once a level
-                ' collapses, the later ones are zeroed, and tmp counts the distinct steps.
+                ' Each level is kept only if it is set and differs from the level before it. Once a
+                ' level collapses, the later ones are zeroed, and tmp counts the distinct steps.
                 ' Example: 10=400, 30=300, 50=200, 100=100 gives tmp=3.
                 If __Lodsection10 <> __Lodsection30 And __Lodsection30 <> 0 Then
                     tmp = tmp + 1
@@ -64,16 +64,16 @@ Partial Public Class IniFileAccess
                     __Lodsection100 = 0
                 End If
 
-                If __Lodsection30 <> __Lodsection50 Then
+                If __Lodsection30 <> __Lodsection50 And __Lodsection50 <> 0 Then
                     tmp = tmp + 1
                 Else
                     __Lodsection50 = 0
                     __Lodsection100 = 0
                 End If
-                If __Lodsection50 <> __Lodsection100 Then
+                If __Lodsection50 <> __Lodsection100 And __Lodsection100 <> 0 Then
                     tmp = tmp + 1
-                    ' This is computed only when levels 50 and 100 differ. With level 0 = 1000 and
-                    ' the example values, it gives 1000-400-300-200-100 = 0.
+                    ' This is computed only when level 100 is set and differs from level 50. With
+                    ' level 0 = 1000 and the example values, it gives 1000-400-300-200-100 = 0.
                     jederanderer = _Lodsection0 - __Lodsection10 - __Lodsection30 - __Lodsection50 - __Lodsection100
                 Else
                     __Lodsection100 = 0
@@ -256,13 +256,12 @@ Partial Public Class IniFileAccess
                             Achsen_Lesen.Add(_temp_Int & "-#-" & _temp_Value)
                         End If
 
-                        _Achsen_COunter = 0
+                        _Achsen_COunter += 1
                     Else
                         Exit For
                     End If
                 Next
-                ' _Achsen_COunter is 0 on every path here, so this second pass always runs. Its
-                ' entries follow those of the first pass.
+                ' The second pass runs only when the first one found no axis.
                 If _Achsen_COunter = 0 Then
                     Dim axisname As String
                     Dim j As Integer

@@ -50,6 +50,7 @@ Public Class ViewerTests
     <InlineData(100, 40, 40, 20, 10, 0, 40, 0, 0, 0, 0)>
     <InlineData(100, 40, 30, 20, 20, 2, 40, 30, 20, 0, 0)>
     <InlineData(100, 0, 30, 20, 10, 3, 100, 30, 20, 10, -60)>
+    <InlineData(100, 40, 30, 0, 10, 1, 40, 30, 0, 0, 0)>
     Public Sub Modell_Auswerten_Alt_FoldsTheLodLevels(l1 As Integer, l2 As Integer, l3 As Integer, l4 As Integer, l5 As Integer,
                                                    count As Integer, lod0 As Integer, lod1 As Integer, lod2 As Integer, lod3 As Integer, lod4 As Integer)
         Dim d As MyFunc.Daten_Modell = Ini.Modell_Auswerten_Alt(Viewer(0, l1, l2, l3, l4, l5), "m.3dm", 0)
@@ -71,14 +72,18 @@ Public Class ViewerTests
         Dim v = Viewer(0, 1000, 400, 300, 200, 100)
         Dim result = Ini.Achsen_Lesen(v, "C:\Resourcen\Modell.3dm", "Achsen Lod Kabine Sound", False)
         Assert.Equal({"3", "400", "300", "200", "100", "0", "True", "False", "True", "False", "False",
-                      "3-#-Stromabnehmer-#-0-#-0", "0-#-Tür-#-0-#-0",
-                      "0-#-Tür-#-0-#-0", "3-#-Stromabnehmer-#-3-#-30"}, result)
+                      "3-#-Stromabnehmer-#-0-#-0", "0-#-Tür-#-0-#-0"}, result)
+        ' A zero level ends the steps like a repeated one.
+        Assert.Equal({"1", "40", "30", "0", "0", "0"}, Ini.Achsen_Lesen(Viewer(0, 100, 40, 30, 0, 10), "m.3dm", "Lod", False))
     End Sub
 
     <Fact>
     Public Sub Achsen_Lesen_GivesTheShortAxisFormWhenChecking()
-        Dim result = Ini.Achsen_Lesen(Viewer(0, 1), "C:\Resourcen\Modell.3dm", "Achsen", True)
-        Assert.Equal({"3-#-Stromabnehmer", "0-#-Tür", "0-#-Tür", "3-#-Stromabnehmer"}, result)
+        Dim v = Viewer(0, 1)
+        Assert.Equal({"3-#-Stromabnehmer", "0-#-Tür"}, Ini.Achsen_Lesen(v, "C:\Resourcen\Modell.3dm", "Achsen", True))
+        ' Only without EEP axes are all axes scanned, skipping "_" and "Basis" names.
+        v.EEPAxes.Clear()
+        Assert.Equal({"0-#-Tür", "3-#-Stromabnehmer"}, Ini.Achsen_Lesen(v, "C:\Resourcen\Modell.3dm", "Achsen", True))
     End Sub
 
     <Fact>
