@@ -366,26 +366,30 @@ Partial Public Class IniFileAccess
                 End Try
                 Exit For
             Next
-            ' If no hive held the key, EEPReghku_u is still Nothing here and this read throws.
-            LastAnlage = EEPReghku_u.GetValue("LastAnl").ToString
-            CtrlWin = EEPReghku_u.GetValue("CtrlWindow").ToString
-            ScanWert = EEPReghku_u.GetValue("Scan").ToString
-            VersNr = EEPReghku_u.GetValue("Version", 0)
-            ' For versions 11 to 14 the resource folder is always built from the install folder;
-            ' ResBase is not read.
-            ResPfad = EepPfad & "\Resourcen"
+            Try
+                ' If no hive held the key, EEPReghku_u is still Nothing here and this read
+                ' throws, so the Catch leaves Erg as Nothing.
+                LastAnlage = EEPReghku_u.GetValue("LastAnl").ToString
+                CtrlWin = EEPReghku_u.GetValue("CtrlWindow").ToString
+                ScanWert = EEPReghku_u.GetValue("Scan").ToString
+                VersNr = EEPReghku_u.GetValue("Version", 0)
+                ' For versions 11 to 14 the resource folder is always built from the install
+                ' folder; ResBase is not read.
+                ResPfad = EepPfad & "\Resourcen"
 
-            If VersNr > 0 Then
-                ' 720896 is 11 × 65536, so a stored 720899 gives 3. VersText is a String, so the
-                ' difference is kept as its decimal text.
-                VersText = VersNr - 720896 'EEP 11 = 720896
-            Else
-                VersText = 0
-            End If
+                If VersNr > 0 Then
+                    ' 720896 is 11 × 65536, so a stored 720899 gives 3. VersText is a String, so
+                    ' the difference is kept as its decimal text.
+                    VersText = VersNr - 720896 'EEP 11 = 720896
+                Else
+                    VersText = 0
+                End If
 
-            ' CtrlWin is a UInteger, so this field holds the numeric registry value rather than
-            ' "True" or "False".
-            Erg = EepPfad & "--##--" & ResPfad & "--##--" & VersText & "--##--" & CtrlWin & "--##--" & ScanWert & "--##--" & LastAnlage
+                ' CtrlWin is a UInteger, so this field holds the numeric registry value rather
+                ' than "True" or "False".
+                Erg = EepPfad & "--##--" & ResPfad & "--##--" & VersText & "--##--" & CtrlWin & "--##--" & ScanWert & "--##--" & LastAnlage
+            Catch
+            End Try
         End If
         If Version = 12 Then
             Try

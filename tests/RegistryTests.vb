@@ -69,6 +69,8 @@ Public Class RegistryTests
         Keys(LM, "SOFTWARE\Trend\EEP 12.00\EEXP", "Directory", "C:\E12")
         Keys(RegistryHive.Users, "S-1-5-21-7\Software\Trend\EEP 12.00\EEXP", "LastAnl", "z.anl", "CtrlWindow", 1, "Scan", "5", "Version", 786434)
         Assert.Equal("C:\E12--##--C:\E12\Resourcen--##--2--##--1--##--5--##--z.anl", Ini.Starten(12))
+        ' No user hive holds version 11, so there is no result, as for 12 to 14.
+        Assert.Null(Ini.Starten(11))
     End Sub
 
     <Fact>
