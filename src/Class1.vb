@@ -67,9 +67,11 @@ Partial Public Class IniFileAccess
         ' TrackID ermitteln
         Dim TrackIDGet As Integer = -1
         Dim ModelGeladen As Boolean
-        ' The loop ends only once the viewer writes a TrackID of 0 or more, and it has no delay or
-        ' timeout. A returned 0 is replaced by GetModelInfo / 2, rounded half to even into an
-        ' Integer, so 5 gives 2.5 and is stored as 2.
+        Dim Versuche As Integer = 0
+        ' The loop asks every 10 ms until the viewer writes a TrackID of 0 or more, for at most 10
+        ' seconds; a model that has not loaded by then keeps TrackID -1. A returned 0 is replaced
+        ' by GetModelInfo / 2, rounded half to even into an Integer, so 5 gives 2.5 and is stored
+        ' as 2.
         Do
             ModelGeladen = Woher.GetTrackId(TrackIDGet)
             If TrackIDGet = 0 Then
@@ -78,7 +80,9 @@ Partial Public Class IniFileAccess
             Else
                 ModellDaten.TrackID = TrackIDGet
             End If
-        Loop While TrackIDGet <= -1
+            If TrackIDGet <= -1 Then System.Threading.Thread.Sleep(10)
+            Versuche += 1
+        Loop While TrackIDGet <= -1 And Versuche < 1000
 
         System.Threading.Thread.Sleep(100)
         cabs = Woher.IsCabin ' Ist es ein Fahrzeug?

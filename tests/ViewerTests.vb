@@ -68,6 +68,15 @@ Public Class ViewerTests
     End Sub
 
     <Fact>
+    Public Sub Modell_Auswerten_Alt_GivesUpOnAModelThatNeverLoads()
+        Dim v = Viewer(0, 100, 40, 30, 20, 10)
+        v.TrackId = -1
+        Dim task = Threading.Tasks.Task.Run(Function() Ini.Modell_Auswerten_Alt(v, "m.3dm", 0))
+        Assert.True(task.Wait(30000))
+        Assert.Equal(-1, CType(task.Result, MyFunc.Daten_Modell).TrackID)
+    End Sub
+
+    <Fact>
     Public Sub Achsen_Lesen_ListsTheAskedSections()
         Dim v = Viewer(0, 1000, 400, 300, 200, 100)
         Dim result = Ini.Achsen_Lesen(v, "C:\Resourcen\Modell.3dm", "Achsen Lod Kabine Sound", False)
