@@ -275,16 +275,18 @@ Partial Public Class IniFileAccess
 
         result = ""
         EirntagName = ""
-        ' Looks in the sections Prefix00 to Prefix99 for the one whose FilterSection equals the
-        ' given value. The comparison is case-sensitive, and the quotes around the stored value
-        ' are already removed.
-        For Key1 As Integer = 0 To 99
+        ' Looks in the sections Prefix00 to Prefix3000, the ones INF_Eintrag_Schreiben fills, for
+        ' the one whose FilterSection equals the given value. The comparison is case-sensitive,
+        ' and the quotes around the stored value are already removed. Without one nothing is
+        ' written.
+        For Key1 As Integer = 0 To 3000
             Key = Format(Key1, "00")
             EirntagName = KeyDatei & Key
             Returnwert = GetPrivateProfileString(EirntagName, "FilterSection", Nothing, Rückgabe, Rückgabe.Length, INF_Datei_Pfad)
             result = Left$(Rückgabe, Returnwert)
             If result = FilterSection Then Exit For
         Next
+        If result <> FilterSection Then Exit Sub
         For Key1 As Integer = 0 To 99
             ' Liste must contain "LEER" within its first 100 items or have at least 100 items,
             ' otherwise the index runs past its end. Existing ScanPath keys numbered above the

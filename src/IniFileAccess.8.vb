@@ -477,14 +477,14 @@ Partial Public Class IniFileAccess
         WertStelle = 0
         Dim IniStream As StreamReader = New StreamReader(Suchpfad)
         Dim Dummy As String = IniStream.ReadLine
+        IniStream.Close()
+        IniStream.Dispose()
         Dummy = Replace(Dummy, "[", "")
         Dummy = Replace(Dummy, "]", "")
         ' Here three characters are cut and sections use three digits. Example: "Kon_001" gives
         ' "Kon_", and sections "Kon_001", "Kon_002" and so on are read. From 1000 on, the number
         ' has four digits. Reading stops at the first section without a Name.
         Dummy = Left(Dummy, Dummy.Length - 3)
-        IniStream.Close()
-        IniStream.Dispose()
         Dim SchleifenZahlString As String, IniKategorieSchleife As String
 
         For i As Integer = 1 To 3000 Step 1

@@ -51,6 +51,7 @@ Partial Public Class IniFileAccess
                         For jj = 0 To Maxi4 - 1
 
                             tmp = Doc.Elements("Gleissystem")(ID).Elements("Gleis")(ix).Elements("Meldung")(jj).@name
+                            If tmp = Nothing Then Continue For
 
                             If Not Rückgabe.Contains(tmp) Then
                                 Rückgabe.Add(tmp)

@@ -72,6 +72,7 @@ Partial Public Class IniFileAccess
                 rKey2.SetValue("PathMODS", _zeile.PathMODS)
                 rKey2.SetValue("PathMOVL", _zeile.PathMOVL)
                 rKey2.SetValue("PathMOVS", _zeile.PathMOVS)
+                rKey2.Close()
             End If
 
             If _zeile.HNVersion = 9 Then
@@ -92,6 +93,7 @@ Partial Public Class IniFileAccess
                 rKey2.SetValue("PathMODS", _zeile.PathMODS)
                 rKey2.SetValue("PathMOVL", _zeile.PathMOVL)
                 rKey2.SetValue("PathMOVS", _zeile.PathMOVS)
+                rKey2.Close()
             End If
 
             If _zeile.HNVersion = 10 Then
@@ -112,6 +114,7 @@ Partial Public Class IniFileAccess
                 rKey2.SetValue("PathMODS", _zeile.PathMODS)
                 rKey2.SetValue("PathMOVL", _zeile.PathMOVL)
                 rKey2.SetValue("PathMOVS", _zeile.PathMOVS)
+                rKey2.Close()
             End If
 
             If _zeile.HNVersion = 11 Then
@@ -137,6 +140,7 @@ Partial Public Class IniFileAccess
                 rKey2.SetValue("PathMODS", _zeile.PathMODS)
                 rKey2.SetValue("PathMOVL", _zeile.PathMOVL)
                 rKey2.SetValue("PathMOVS", _zeile.PathMOVS)
+                rKey2.Close()
 
             End If
 
