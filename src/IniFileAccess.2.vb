@@ -251,6 +251,8 @@ Partial Public Class IniFileAccess
                         ' When Pruefen is set, each entry is only "index-#-name". Otherwise the
                         ' two axis values are appended, separated by "-#-".
                         If Pruefen = False Then
+                            ' The two values are those of the axis with the number given.
+                            Res = Woher.GetAxisInfo(_temp_Int, New String("#", 58), _axis1, _axis2)
                             Achsen_Lesen.Add(_temp_Int & "-#-" & _temp_Value & "-#-" & _axis1 & "-#-" & _axis2)
                         Else
                             Achsen_Lesen.Add(_temp_Int & "-#-" & _temp_Value)

@@ -81,7 +81,7 @@ Public Class ViewerTests
         Dim v = Viewer(0, 1000, 400, 300, 200, 100)
         Dim result = Ini.Achsen_Lesen(v, "C:\Resourcen\Modell.3dm", "Achsen Lod Kabine Sound", False)
         Assert.Equal({"3", "400", "300", "200", "100", "0", "True", "False", "True", "False", "False",
-                      "3-#-Stromabnehmer-#-0-#-0", "0-#-Tür-#-0-#-0"}, result)
+                      "3-#-Stromabnehmer-#-3-#-30", "0-#-Tür-#-0-#-0"}, result)
         ' A zero level ends the steps like a repeated one.
         Assert.Equal({"1", "40", "30", "0", "0", "0"}, Ini.Achsen_Lesen(Viewer(0, 100, 40, 30, 0, 10), "m.3dm", "Lod", False))
     End Sub
