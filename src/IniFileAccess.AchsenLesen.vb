@@ -49,15 +49,16 @@ Partial Public Class IniFileAccess
                 jederanderer = 0
 
 
-                Dim tmp As Integer = 0
+                Dim _AnzahlLod As Integer = 0
                 ' A zero level-10 value falls back to the level-0 value.
                 If _Lodsection10 = 0 Then __Lodsection10 = _Lodsection0
 
                 ' Each level is kept only if it is set and differs from the level before it. Once a
-                ' level collapses, the later ones are zeroed, and tmp counts the distinct steps.
-                ' Example: 10=400, 30=300, 50=200, 100=100 gives tmp=3.
+                ' level collapses, the later ones are zeroed, and _AnzahlLod counts the distinct
+                ' steps.
+                ' Example: 10=400, 30=300, 50=200, 100=100 gives _AnzahlLod=3.
                 If __Lodsection10 <> __Lodsection30 And __Lodsection30 <> 0 Then
-                    tmp = tmp + 1
+                    _AnzahlLod = _AnzahlLod + 1
                 Else
                     __Lodsection30 = 0
                     __Lodsection50 = 0
@@ -65,13 +66,13 @@ Partial Public Class IniFileAccess
                 End If
 
                 If __Lodsection30 <> __Lodsection50 And __Lodsection50 <> 0 Then
-                    tmp = tmp + 1
+                    _AnzahlLod = _AnzahlLod + 1
                 Else
                     __Lodsection50 = 0
                     __Lodsection100 = 0
                 End If
                 If __Lodsection50 <> __Lodsection100 And __Lodsection100 <> 0 Then
-                    tmp = tmp + 1
+                    _AnzahlLod = _AnzahlLod + 1
                     ' This is computed only when level 100 is set and differs from level 50. With
                     ' level 0 = 1000 and the example values, it gives 1000-400-300-200-100 = 0.
                     jederanderer = _Lodsection0 - __Lodsection10 - __Lodsection30 - __Lodsection50 - __Lodsection100
@@ -79,11 +80,11 @@ Partial Public Class IniFileAccess
                     __Lodsection100 = 0
                 End If
 
-                KVP = tmp & "-#-" & __Lodsection10 & "-#-" & __Lodsection30 & "-#-" & __Lodsection50 & "-#-" & __Lodsection100 & "-#-" & jederanderer
+                KVP = _AnzahlLod & "-#-" & __Lodsection10 & "-#-" & __Lodsection30 & "-#-" & __Lodsection50 & "-#-" & __Lodsection100 & "-#-" & jederanderer
 
                 ' The list holds strings, so numbers are stored as text and Booleans as "True" or
                 ' "False".
-                Achsen_Lesen.Add(tmp)
+                Achsen_Lesen.Add(_AnzahlLod)
                 Achsen_Lesen.Add(__Lodsection10)
                 Achsen_Lesen.Add(__Lodsection30)
                 Achsen_Lesen.Add(__Lodsection50)
@@ -228,7 +229,7 @@ Partial Public Class IniFileAccess
 
             End If
             If Was.Contains("Achsen") Then
-                Dim _Achsen_COunter As Integer
+                Dim _Achsen_Counter As Integer
                 Dim Res As Boolean
                 Dim _temp_Value As String
                 Dim _temp_Int As Integer
@@ -236,7 +237,7 @@ Partial Public Class IniFileAccess
 
                 Dim _axis1, _axis2 As Single
                 'Achsen
-                _Achsen_COunter = 0
+                _Achsen_Counter = 0
 
                 ' Scans at most 51 indices. The buffer is prefilled with "#" for the object to
                 ' write into. A name starting with Chr(0) marks the end.
@@ -258,13 +259,13 @@ Partial Public Class IniFileAccess
                             Achsen_Lesen.Add(_temp_Int & "-#-" & _temp_Value)
                         End If
 
-                        _Achsen_COunter += 1
+                        _Achsen_Counter += 1
                     Else
                         Exit For
                     End If
                 Next
                 ' The second pass runs only when the first one found no axis.
-                If _Achsen_COunter = 0 Then
+                If _Achsen_Counter = 0 Then
                     Dim axisname As String
                     Dim j As Integer
 

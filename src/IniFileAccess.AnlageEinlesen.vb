@@ -1,6 +1,6 @@
 Partial Public Class IniFileAccess
 
-    Dim Gebauede As New List(Of String)
+    Dim Gebaeude As New List(Of String)
 
     Function Anlage_Einlesen(ByVal AnlagenName As String, ByVal Segment As String, ByVal ID As Integer) As List(Of String)
 
@@ -81,7 +81,7 @@ Partial Public Class IniFileAccess
             End Try
 
             ' Runs on every Immobilie request, whether or not the read above succeeded.
-            Gebauede.Clear()
+            Gebaeude.Clear()
 
         End If
 

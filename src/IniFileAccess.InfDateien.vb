@@ -43,7 +43,7 @@ Partial Public Class IniFileAccess
         Dim Key As String
         Dim result As String
         Dim Eintrag As String
-        Dim DummyEntry1 As Integer
+        Dim Nummer As Integer
 
         Dim Rückgabe As String = New String(" "c, 1024)
         Returnwert = 0
@@ -54,8 +54,8 @@ Partial Public Class IniFileAccess
             ' Format gives File00 to File99, then File100 to File300. Empty slots and the two
             ' placeholder files are skipped case-insensitively, so gaps in the numbering do no
             ' harm.
-            For DummyEntry1 = 0 To 300
-                Key = Format(DummyEntry1, "00")
+            For Nummer = 0 To 300
+                Key = Format(Nummer, "00")
                 Entry = "File" & Key
                 EntryName = "TreeOrder"
                 ' GetPrivateProfileString returns the number of characters copied, so Left cuts
@@ -105,9 +105,9 @@ Partial Public Class IniFileAccess
         Dim Rückgabe As String = New String(" "c, 1024)
         Dim Ergvorher As String = ""
         Dim DummyEingabe As String
-        Dim Dummy(5) As String
-        Dim DummyEntry As String
-        DummyEntry = "-##-"
+        Dim Felder(5) As String
+        Dim Trenner As String
+        Trenner = "-##-"
         Returnwert = 0
 
         ' UCase before Replace makes the extension match regardless of case, so the returned path
@@ -117,37 +117,37 @@ Partial Public Class IniFileAccess
         DummyEingabe = "FileInfo"
         Entry = "Name_GER"
         Returnwert = GetPrivateProfileString(DummyEingabe, Entry, Nothing, Rückgabe, Rückgabe.Length, Pfad)
-        Dummy(0) = Left$(Rückgabe, Returnwert)
+        Felder(0) = Left$(Rückgabe, Returnwert)
         'Description_GER
         Entry = "FileInfo"
         DummyEingabe = "Description_GER"
         Returnwert = GetPrivateProfileString(Entry, DummyEingabe, Nothing, Rückgabe, Rückgabe.Length, Pfad)
-        Dummy(1) = Left$(Rückgabe, Returnwert)
+        Felder(1) = Left$(Rückgabe, Returnwert)
         'PdfDoc_GER
         Entry = "FileInfo"
         DummyEingabe = "PdfDoc_GER"
         Returnwert = GetPrivateProfileString(Entry, DummyEingabe, Nothing, Rückgabe, Rückgabe.Length, Pfad)
-        Dummy(2) = Left$(Rückgabe, Returnwert)
+        Felder(2) = Left$(Rückgabe, Returnwert)
         'Creator_Model
         Entry = "FileInfo"
         DummyEingabe = "Creator_Model"
         Returnwert = GetPrivateProfileString(Entry, DummyEingabe, Nothing, Rückgabe, Rückgabe.Length, Pfad)
-        Dummy(3) = Left$(Rückgabe, Returnwert)
+        Felder(3) = Left$(Rückgabe, Returnwert)
         'Deployment_Start
         Entry = "FileInfo"
         DummyEingabe = "Deployment_Start"
         Returnwert = GetPrivateProfileString(Entry, DummyEingabe, Nothing, Rückgabe, Rückgabe.Length, Pfad)
-        Dummy(4) = Left$(Rückgabe, Returnwert)
+        Felder(4) = Left$(Rückgabe, Returnwert)
         'Deployment_End
         Entry = "FileInfo"
         DummyEingabe = "Deployment_End"
         Returnwert = GetPrivateProfileString(Entry, DummyEingabe, Nothing, Rückgabe, Rückgabe.Length, Pfad)
-        Dummy(5) = Left$(Rückgabe, Returnwert)
+        Felder(5) = Left$(Rückgabe, Returnwert)
 
         ' Seven fields joined by "-##-": name, description, PDF, creator, deployment start,
         ' deployment end and the INI path. Missing keys give empty fields, so the field count
         ' stays fixed.
-        Erg1 = Dummy(0) & DummyEntry & Dummy(1) & DummyEntry & Dummy(2) & DummyEntry & Dummy(3) & DummyEntry & Dummy(4) & DummyEntry & Dummy(5) & DummyEntry & Pfad
+        Erg1 = Felder(0) & Trenner & Felder(1) & Trenner & Felder(2) & Trenner & Felder(3) & Trenner & Felder(4) & Trenner & Felder(5) & Trenner & Pfad
         Return Erg1
 
     End Function
@@ -182,34 +182,34 @@ Partial Public Class IniFileAccess
         Dim Returnwert As Integer
         Returnwert = 0
         Dim Key As String
-        Dim EirntagName As String
+        Dim EintragName As String
         Dim result As String
 
         ' Tries Prefix01 to Prefix3000. Format pads only to two digits, so 100 and up append three
         ' or four digits. The first section without a Name_GER value is filled. If all are used,
         ' an empty string is returned.
-        For DummyEingabe As Integer = 1 To 3000
-            Key = Format(DummyEingabe, "00")
-            EirntagName = KeyDatei & Key
-            Returnwert = GetPrivateProfileString(EirntagName, "Name_GER", Nothing, Rückgabe, Rückgabe.Length, INF_Datei_Pfad)
+        For Nummer As Integer = 1 To 3000
+            Key = Format(Nummer, "00")
+            EintragName = KeyDatei & Key
+            Returnwert = GetPrivateProfileString(EintragName, "Name_GER", Nothing, Rückgabe, Rückgabe.Length, INF_Datei_Pfad)
             result = Left$(Rückgabe, Returnwert)
             If result = "" Then
                 Dim Text As String
 
                 Text = Chr(34) + UnterKategorie + Chr(34)
-                WritePrivateProfileString(EirntagName, "Name_ENG", Text, INF_Datei_Pfad)
+                WritePrivateProfileString(EintragName, "Name_ENG", Text, INF_Datei_Pfad)
                 Text = Chr(34) + UnterKategorie + Chr(34)
-                WritePrivateProfileString(EirntagName, "Name_GER", Text, INF_Datei_Pfad)
+                WritePrivateProfileString(EintragName, "Name_GER", Text, INF_Datei_Pfad)
                 Text = Chr(34) + UnterKategorie + Chr(34)
-                WritePrivateProfileString(EirntagName, "Name_FRA", Text, INF_Datei_Pfad)
+                WritePrivateProfileString(EintragName, "Name_FRA", Text, INF_Datei_Pfad)
                 Text = Chr(34) + UnterKategorie + Chr(34)
-                WritePrivateProfileString(EirntagName, "Name_POL", Text, INF_Datei_Pfad)
-                Text = Chr(34) + EirntagName + Chr(34)
-                WritePrivateProfileString(EirntagName, "FilterSection", Text, INF_Datei_Pfad)
+                WritePrivateProfileString(EintragName, "Name_POL", Text, INF_Datei_Pfad)
+                Text = Chr(34) + EintragName + Chr(34)
+                WritePrivateProfileString(EintragName, "FilterSection", Text, INF_Datei_Pfad)
                 ' Types is written without quotes, and only when given, so an empty value never
                 ' creates the key.
-                If _TypeWert <> "" Then WritePrivateProfileString(EirntagName, "Types", _TypeWert, INF_Datei_Pfad)
-                Erg = EirntagName
+                If _TypeWert <> "" Then WritePrivateProfileString(EintragName, "Types", _TypeWert, INF_Datei_Pfad)
+                Erg = EintragName
                 Exit For
             End If
         Next
@@ -257,9 +257,9 @@ Partial Public Class IniFileAccess
         Dim Returnwert As Integer
         Returnwert = 0
         Dim Key As String
-        Dim EirntagName As String
+        Dim EintragName As String
         Dim result As String
-        Dim dpt As Integer
+        Dim AbschnittLaenge As Integer
 
 
         Dim Datei As New StreamReader(INF_Datei_Pfad)
@@ -270,19 +270,19 @@ Partial Public Class IniFileAccess
         KeyDatei = Replace(KeyDatei, "]", "")
         Datei.Close()
         Datei.Dispose()
-        dpt = KeyDatei.Length
-        KeyDatei = Left(KeyDatei, dpt - 2)      ' wieder entfernen
+        AbschnittLaenge = KeyDatei.Length
+        KeyDatei = Left(KeyDatei, AbschnittLaenge - 2)      ' wieder entfernen
 
         result = ""
-        EirntagName = ""
+        EintragName = ""
         ' Looks in the sections Prefix00 to Prefix3000, the ones INF_Eintrag_Schreiben fills, for
         ' the one whose FilterSection equals the given value. The comparison is case-sensitive,
         ' and the quotes around the stored value are already removed. Without one nothing is
         ' written.
         For Key1 As Integer = 0 To 3000
             Key = Format(Key1, "00")
-            EirntagName = KeyDatei & Key
-            Returnwert = GetPrivateProfileString(EirntagName, "FilterSection", Nothing, Rückgabe, Rückgabe.Length, INF_Datei_Pfad)
+            EintragName = KeyDatei & Key
+            Returnwert = GetPrivateProfileString(EintragName, "FilterSection", Nothing, Rückgabe, Rückgabe.Length, INF_Datei_Pfad)
             result = Left$(Rückgabe, Returnwert)
             If result = FilterSection Then Exit For
         Next
@@ -430,7 +430,7 @@ Partial Public Class IniFileAccess
 
         ergvorher = ""
 
-        Dim Dummy1 As String = ""
+        Dim Abschnitt As String = ""
         ' The list holds an optional CDIn or CDOut marker, then the header name, then one name per
         ' numbered section. It ends with the section prefix as a terminator.
         If Suchpfad.EndsWith("CDIn") Then Erg.Add("CDIn")
@@ -440,34 +440,34 @@ Partial Public Class IniFileAccess
             Dim Index As String = ""
             Dim Datei As StreamReader = New StreamReader(Suchpfad)
 
-            Dummy1 = Replace(Datei.ReadLine(), "[", "")         ' [Daten]     
-            Dummy1 = Replace(Dummy1, "]", "")
+            Abschnitt = Replace(Datei.ReadLine(), "[", "")         ' [Daten]     
+            Abschnitt = Replace(Abschnitt, "]", "")
             Datei.Close()
             Datei.Dispose()
             ' Only the exact code "DE" selects German. Everything else reads English.
             If Sprache = "DE" Then
-                Returnwert = GetPrivateProfileString(Dummy1, "Name_GER", Nothing, Rückgabe, Rückgabe.Length, Suchpfad)
+                Returnwert = GetPrivateProfileString(Abschnitt, "Name_GER", Nothing, Rückgabe, Rückgabe.Length, Suchpfad)
             Else
-                Returnwert = GetPrivateProfileString(Dummy1, "Name_ENG", Nothing, Rückgabe, Rückgabe.Length, Suchpfad)
+                Returnwert = GetPrivateProfileString(Abschnitt, "Name_ENG", Nothing, Rückgabe, Rückgabe.Length, Suchpfad)
             End If
             Erg.Add(Left$(Rückgabe, Returnwert))
-            Dim DummyDim As Integer = Dummy1.Length
+            Dim AbschnittLaenge As Integer = Abschnitt.Length
             ' Creator files use three-digit suffixes and a plain Name key, e.g. "Creator_001". The
             ' match is case-sensitive, so the file name must be lower case in the path.
             If Suchpfad.Contains("creator_model.inf") Or Suchpfad.Contains("creator_original.inf") = True Then
-                Dummy1 = Left(Dummy1, DummyDim - 3)
+                Abschnitt = Left(Abschnitt, AbschnittLaenge - 3)
             Else
-                Dummy1 = Left(Dummy1, DummyDim - 2)
+                Abschnitt = Left(Abschnitt, AbschnittLaenge - 2)
             End If
             ' Stops at the first section without a non-empty name, so the numbering must have no
             ' gaps. At most 3000 sections are read.
-            For DummyEingabe As Integer = 1 To 3000
+            For Nummer As Integer = 1 To 3000
                 If Suchpfad.Contains("creator_model.inf") Or Suchpfad.Contains("creator_original.inf") = True Then
-                    ergvorher = Format(DummyEingabe, "000")
+                    ergvorher = Format(Nummer, "000")
                 Else
-                    ergvorher = Format(DummyEingabe, "00")
+                    ergvorher = Format(Nummer, "00")
                 End If
-                Entry = Dummy1 & ergvorher
+                Entry = Abschnitt & ergvorher
 
                 If Suchpfad.Contains("creator_model.inf") Or Suchpfad.Contains("creator_original.inf") = True Then
                     Entry1 = "Name"
@@ -485,7 +485,7 @@ Partial Public Class IniFileAccess
                 If Returnwert > 0 Then
                     Erg.Add(Left$(Rückgabe, Returnwert))
                 Else
-                    Erg.Add(Dummy1)
+                    Erg.Add(Abschnitt)
                     Exit For
                 End If
             Next
@@ -509,7 +509,7 @@ Partial Public Class IniFileAccess
 
         ergvorher = ""
 
-        Dim Dummy1 As String = ""
+        Dim Abschnitt As String = ""
         Dim myArray As String()
         If Suchpfad.EndsWith("CDIn") Then Erg.Add("CDIn")
         If Suchpfad.EndsWith("CDOut") Then Erg.Add("CDOut")
@@ -518,40 +518,40 @@ Partial Public Class IniFileAccess
             Dim Index As String = ""
             Dim Datei As StreamReader = New StreamReader(Suchpfad)
 
-            Dummy1 = Replace(Datei.ReadLine(), "[", "")         ' [Daten]     
-            Dummy1 = Replace(Dummy1, "]", "")
+            Abschnitt = Replace(Datei.ReadLine(), "[", "")         ' [Daten]     
+            Abschnitt = Replace(Abschnitt, "]", "")
             ' Splitting the header on "_" needs at least one underscore, otherwise myArray(1) does
             ' not exist. For example, "Gebaeude_01" adds "Gebaeude" and "01".
-            myArray = Split(Dummy1, "_")
+            myArray = Split(Abschnitt, "_")
 
             Datei.Close()
             Datei.Dispose()
-            Erg.Add(Dummy1)
+            Erg.Add(Abschnitt)
             Erg.Add(myArray(0))
             Erg.Add(myArray(1))
             ' Here the culture name "de-DE" selects German, not "DE" as in INF_Lesen.
             If Sprache = "de-DE" Then
-                Returnwert = GetPrivateProfileString(Dummy1, "Name_GER", Nothing, Rückgabe, Rückgabe.Length, Suchpfad)
+                Returnwert = GetPrivateProfileString(Abschnitt, "Name_GER", Nothing, Rückgabe, Rückgabe.Length, Suchpfad)
             Else
-                Returnwert = GetPrivateProfileString(Dummy1, "Name_ENG", Nothing, Rückgabe, Rückgabe.Length, Suchpfad)
+                Returnwert = GetPrivateProfileString(Abschnitt, "Name_ENG", Nothing, Rückgabe, Rückgabe.Length, Suchpfad)
             End If
             Erg.Add(Left$(Rückgabe, Returnwert))
-            Dim DummyDim As Integer = Dummy1.Length
+            Dim AbschnittLaenge As Integer = Abschnitt.Length
             If Suchpfad.Contains("creator_model.inf") Or Suchpfad.Contains("creator_original.inf") = True Then
-                Dummy1 = Left(Dummy1, DummyDim - 3)
+                Abschnitt = Left(Abschnitt, AbschnittLaenge - 3)
             Else
-                Dummy1 = Left(Dummy1, DummyDim - 2)
+                Abschnitt = Left(Abschnitt, AbschnittLaenge - 2)
             End If
 
 
-            For DummyEingabe As Integer = 1 To 3000
+            For Nummer As Integer = 1 To 3000
                 If Suchpfad.Contains("creator_model.inf") Or Suchpfad.Contains("creator_original.inf") = True Then
-                    ergvorher = Format(DummyEingabe, "000")
+                    ergvorher = Format(Nummer, "000")
                 Else
-                    ergvorher = Format(DummyEingabe, "00")
+                    ergvorher = Format(Nummer, "00")
                 End If
 
-                Entry = Dummy1 & ergvorher
+                Entry = Abschnitt & ergvorher
 
 
                 If Suchpfad.Contains("creator_model.inf") Or Suchpfad.Contains("creator_original.inf") = True Then
@@ -570,7 +570,7 @@ Partial Public Class IniFileAccess
                 If Returnwert > 0 Then
                     Erg.Add(Left$(Rückgabe, Returnwert))
                 Else
-                    Erg.Add(Dummy1)
+                    Erg.Add(Abschnitt)
                     Exit For
                 End If
             Next
@@ -594,7 +594,7 @@ Partial Public Class IniFileAccess
 
         ergvorher = ""
 
-        Dim Dummy1 As String = ""
+        Dim Abschnitt As String = ""
 
         If System.IO.File.Exists(Suchpfad) Then
 
@@ -602,24 +602,24 @@ Partial Public Class IniFileAccess
                 Dim Index As String = ""
                 Dim Datei As StreamReader = New StreamReader(Suchpfad)
                 Dim DummyArray As String()
-                Dummy1 = Replace(Datei.ReadLine(), "[", "")         ' [Daten]     
-                Dummy1 = Replace(Dummy1, "]", "")
-                DummyArray = Split(Dummy1, "_")
+                Abschnitt = Replace(Datei.ReadLine(), "[", "")         ' [Daten]     
+                Abschnitt = Replace(Abschnitt, "]", "")
+                DummyArray = Split(Abschnitt, "_")
 
                 Datei.Close()
                 Datei.Dispose()
                 ' InStrRev splits at the last underscore, e.g. "Gleis_Weiche_01" gives
                 ' "Gleis_Weiche_" and "01". Without an underscore it returns 0, so the left part
                 ' is empty and the right part is the whole name.
-                Dim DimDummy As Integer = InStrRev(Dummy1, "_")
-                Dim DummyLinks As String
-                Dim DummyRechts As String
-                DummyLinks = Left(Dummy1, DimDummy)
-                DummyRechts = Mid(Dummy1, DimDummy + 1)
+                Dim Trennstelle As Integer = InStrRev(Abschnitt, "_")
+                Dim Links As String
+                Dim Rechts As String
+                Links = Left(Abschnitt, Trennstelle)
+                Rechts = Mid(Abschnitt, Trennstelle + 1)
 
-                Erg.Add(Dummy1)
-                Erg.Add(DummyLinks)
-                Erg.Add(DummyRechts)
+                Erg.Add(Abschnitt)
+                Erg.Add(Links)
+                Erg.Add(Rechts)
                 Return Erg
 
             End If
@@ -628,11 +628,11 @@ Partial Public Class IniFileAccess
 
 
             If Not (Eintrag_Name.Contains("ScanPath")) Then
-                Dim EinrtragString As String
-                Dim EntryStringstring As String
-                EinrtragString = Key_Name + ergvorher
-                EntryStringstring = Nothing
-                Returnwert = GetPrivateProfileString(EinrtragString, Eintrag_Name, EntryStringstring, Rückgabe, Rückgabe.Length, Suchpfad)
+                Dim EintragAbschnitt As String
+                Dim EintragSchluessel As String
+                EintragAbschnitt = Key_Name + ergvorher
+                EintragSchluessel = Nothing
+                Returnwert = GetPrivateProfileString(EintragAbschnitt, Eintrag_Name, EintragSchluessel, Rückgabe, Rückgabe.Length, Suchpfad)
                 Dim LesenWert1 As String()
                 Dim LesenWert2 As String
                 ' Comma-separated values become separate entries. A missing or empty value still
@@ -643,12 +643,12 @@ Partial Public Class IniFileAccess
                 Next
             Else
                 ' Reads ScanPath1 to ScanPath30 and skips empty ones, so gaps are allowed here.
-                For DummyEingabe As Integer = 1 To 30
-                    Dim EinrtragString As String
-                    Dim EntryStringstring As String
-                    EinrtragString = Key_Name + ergvorher
-                    EntryStringstring = Eintrag_Name & DummyEingabe
-                    Returnwert = GetPrivateProfileString(EinrtragString, EntryStringstring, Nothing, Rückgabe, Rückgabe.Length, Suchpfad)
+                For Nummer As Integer = 1 To 30
+                    Dim EintragAbschnitt As String
+                    Dim EintragSchluessel As String
+                    EintragAbschnitt = Key_Name + ergvorher
+                    EintragSchluessel = Eintrag_Name & Nummer
+                    Returnwert = GetPrivateProfileString(EintragAbschnitt, EintragSchluessel, Nothing, Rückgabe, Rückgabe.Length, Suchpfad)
                     If Returnwert > 0 Then
                         Erg.Add(Left$(Rückgabe, Returnwert))
                     End If
@@ -704,7 +704,7 @@ Partial Public Class IniFileAccess
         DB_Daten.Close()
         Dim MD As String()
         Dim Name As String
-        Dim Dummy As String
+        Dim GelesenerPfad As String
         Dim Zeilenpfad As String
         For Each Name In ListNeu
             ' Only names with "ü" or "°" are handled. All other rows stay unchanged.
@@ -714,7 +714,7 @@ Partial Public Class IniFileAccess
                 Zeilenpfad = MD(1)
                 DatenSQL = Nothing
                 If MD(0).Contains("_HD(GK3)") Then
-                    Dummy = MD(1)
+                    GelesenerPfad = MD(1)
                     IniName = Replace(UCase(MD(1)), ".3DM", ".INI")
                     ' Restores ü from the two-character form it has in the stored path, for
                     ' "_HD(GK3)" models only.
@@ -732,17 +732,17 @@ Partial Public Class IniFileAccess
                     ' IniName comes from the path as read, before the umlaut replacement. The row is
                     ' found by its stored path, so sbPfad is set before sPath changes.
                     DB_Command.Parameters.AddWithValue("@Wert", IniName)
-                    DB_Command.Parameters.AddWithValue("@Pfad", Dummy)
+                    DB_Command.Parameters.AddWithValue("@Pfad", GelesenerPfad)
                     DB_Command.ExecuteNonQuery()
                     DB_Command.CommandText = "UPDATE DB_KAT SET sPath = @Wert WHERE sPath LIKE @Pfad"
                     DB_Command.Parameters.Clear()
                     DB_Command.Parameters.AddWithValue("@Wert", MD(1))
-                    DB_Command.Parameters.AddWithValue("@Pfad", Dummy)
+                    DB_Command.Parameters.AddWithValue("@Pfad", GelesenerPfad)
                     DB_Command.ExecuteNonQuery()
                     Zeilenpfad = MD(1)
                     ' MD(1) goes back to the stored path, so the lookups below use the path as
                     ' read.
-                    MD(1) = Dummy
+                    MD(1) = GelesenerPfad
                 End If
 
 
@@ -780,16 +780,16 @@ Partial Public Class IniFileAccess
 
         Dim Entry As String
         Dim Rückgabe As String = New String(" "c, 1024)
-        Dim DummyEingabe As String
+        Dim Abschnitt As String
         Returnwert = 0
 
         Pfad = Replace(UCase(Pfad), ".3DM", ".INI")
         'Name_GER
-        DummyEingabe = "FileInfo"
+        Abschnitt = "FileInfo"
         ' INI key names ignore case, so "Name_Ger" finds Name_GER. A missing key gives an empty
         ' string.
         Entry = "Name_Ger"
-        Returnwert = GetPrivateProfileString(DummyEingabe, Entry, Nothing, Rückgabe, Rückgabe.Length, Pfad)
+        Returnwert = GetPrivateProfileString(Abschnitt, Entry, Nothing, Rückgabe, Rückgabe.Length, Pfad)
         Erg = Left$(Rückgabe, Returnwert)
 
         Return Erg

@@ -9,23 +9,23 @@ Partial Public Class IniFileAccess
     Public Function HeaderLesen(ByVal Suchpfad As String) As String
         Dim Rückgabe As String
         Rückgabe = ""
-        Dim PfeilEtwas As String
-        PfeilEtwas = "-#-"
+        Dim Trenner As String
+        Trenner = "-#-"
 
         Dim IniGanz As String
         Dim IniKategorie As String
         Dim WertStelle As Integer
-        Dim dummy As String
-        dummy = ""
+        Dim Abschnitt As String
+        Abschnitt = ""
         IniKategorie = ""
-        Dim tempHead(30) As String
+        Dim Unterkategorien(30) As String
         Dim i As Integer
 
         Dim lesen As New StreamReader(Suchpfad)
 
-        dummy = lesen.ReadLine
-        dummy = Replace(dummy, "[", "")
-        dummy = Replace(dummy, "]", "")
+        Abschnitt = lesen.ReadLine
+        Abschnitt = Replace(Abschnitt, "[", "")
+        Abschnitt = Replace(Abschnitt, "]", "")
         lesen.Close()
         lesen.Dispose()
 
@@ -36,30 +36,30 @@ Partial Public Class IniFileAccess
         WertStelle = 0
 
         Dim IniKategorieText As String = "Name_GER"
-        WertStelle = GetPrivateProfileString(dummy, IniKategorieText, Nothing, IniGanz, IniGanz.Length, Suchpfad)
+        WertStelle = GetPrivateProfileString(Abschnitt, IniKategorieText, Nothing, IniGanz, IniGanz.Length, Suchpfad)
         Dim Hauptkategorie As String
         Hauptkategorie = Left(IniGanz, WertStelle)
-        Dim DummyZahl As Integer
-        DummyZahl = dummy.Length
+        Dim AbschnittLaenge As Integer
+        AbschnittLaenge = Abschnitt.Length
         ' The section stem is the first line's section name minus its last two characters, so the
         ' header section must be the file's first line and end in two digits. Example:
         ' "[Trucks_00]" gives "Trucks_", and subsections are read as "Trucks_01" to "Trucks_30". A
         ' name shorter than two characters makes Left throw.
-        dummy = Left(dummy, DummyZahl - 2)
+        Abschnitt = Left(Abschnitt, AbschnittLaenge - 2)
         Dim SchleifenZahl As String
         For i = 1 To 30 Step 1
             SchleifenZahl = Format(i, "00")
-            IniKategorie = dummy & SchleifenZahl
+            IniKategorie = Abschnitt & SchleifenZahl
             IniKategorieText = "Name_Ger"
             ' The profile API matches key names regardless of case, so "Name_Ger" reads the same
             ' key as "Name_GER".
             WertStelle = GetPrivateProfileString(IniKategorie, IniKategorieText, Nothing, IniGanz, IniGanz.Length, Suchpfad)
-            tempHead(i - 1) = Left(IniGanz, WertStelle)
+            Unterkategorien(i - 1) = Left(IniGanz, WertStelle)
         Next
 
         ' Only subsection 01 decides whether the stem is appended.
-        If tempHead(0) <> "" Then
-            Rückgabe = Hauptkategorie & PfeilEtwas & dummy
+        If Unterkategorien(0) <> "" Then
+            Rückgabe = Hauptkategorie & Trenner & Abschnitt
         Else
             Rückgabe = Hauptkategorie
         End If
@@ -68,24 +68,24 @@ Partial Public Class IniFileAccess
     Public Function INF_Eintrag_Aendern(ByVal INF_DateiPfad As String, ByVal INF_Datei As String, ByVal NeuerWert As String, ByVal IniEbene As Integer, ByVal AlterWert As String, ByVal Sprache As String) As String
 
         Dim IniStream As StreamReader = New StreamReader(INF_DateiPfad)
-        Dim Dummy As String = IniStream.ReadLine
-        Dim Schleifenzahl As Integer
+        Dim Abschnitt As String = IniStream.ReadLine
+        Dim AbschnittLaenge As Integer
         Dim IniKategorieText As String
         Dim IniKategorie As String, NeueInfoDatei As String
-        Dim SchleifenZahlString As String, IniKategorieSchleife As String, WiederstandsKategorie As String
+        Dim SchleifenZahlString As String, IniKategorieSchleife As String, GelesenerName As String
         Dim NeuerEintrag As String
         Dim WertStelle As Integer
         Dim IniGanz As String
 
-        Dummy = Replace(Dummy, "[", "")
-        Dummy = Replace(Dummy, "]", "")
+        Abschnitt = Replace(Abschnitt, "[", "")
+        Abschnitt = Replace(Abschnitt, "]", "")
 
         ' The reader is closed before any profile call, so the file is no longer held open when it
         ' is written below.
         IniStream.Close()
         IniStream.Dispose()
-        Schleifenzahl = Dummy.Length
-        Dummy = Left(Dummy, Schleifenzahl - 2)
+        AbschnittLaenge = Abschnitt.Length
+        Abschnitt = Left(Abschnitt, AbschnittLaenge - 2)
         NeueInfoDatei = ""
         IniGanz = New String(Chr(32), 1024)
         WertStelle = 0
@@ -94,7 +94,7 @@ Partial Public Class IniFileAccess
         If IniEbene = 1 Then
             ' Level 1 targets the header section, which is the stem plus "00".
             SchleifenZahlString = Format(0, "00")
-            IniKategorie = Dummy & SchleifenZahlString
+            IniKategorie = Abschnitt & SchleifenZahlString
             ' Any Sprache other than "de-DE" goes to the English key. Only that one language key
             ' is rewritten.
             If Sprache = "de-DE" Then
@@ -114,7 +114,7 @@ Partial Public Class IniFileAccess
             ' found is returned, or "" if none matched.
             For i As Integer = 1 To 300 Step 1
                 SchleifenZahlString = Format(i, "00")
-                IniKategorieSchleife = Dummy & SchleifenZahlString
+                IniKategorieSchleife = Abschnitt & SchleifenZahlString
 
                 If Sprache = "de-DE" Then
                     IniKategorieText = "Name_GER"
@@ -123,11 +123,11 @@ Partial Public Class IniFileAccess
                     IniKategorieText = "Name_ENG"
                     WertStelle = GetPrivateProfileString(IniKategorieSchleife, IniKategorieText, Nothing, IniGanz, IniGanz.Length, INF_DateiPfad)
                 End If
-                WiederstandsKategorie = Left(IniGanz, WertStelle)
+                GelesenerName = Left(IniGanz, WertStelle)
 
                 ' The profile API strips a pair of surrounding quotes on read, so this compares
                 ' bare text even though values are written quoted.
-                If WiederstandsKategorie = AlterWert Then
+                If GelesenerName = AlterWert Then
                     If Sprache = "de-DE" Then
                         IniKategorieText = "Name_GER"
                         NeuerEintrag = Chr(34) & NeuerWert & Chr(34)
@@ -207,23 +207,23 @@ Partial Public Class IniFileAccess
     Public Function EintragSchreibenNeu(ByVal INF_DateiPfad As String, ByVal INF_Datei As String, ByVal UnterKategorie As String, ByVal ScanPath1 As String, ByVal ScanPath2 As String, ByVal ScanPath3 As String, ByVal ScanPath4 As String, ByVal ScanPath5 As String, ByVal ScanPath6 As String)
         Dim NeueDatei As String
         Dim IniStream As StreamReader = New StreamReader(INF_DateiPfad)
-        Dim Dummy As String = IniStream.ReadLine
-        Dim Schleifenzahl As Integer
+        Dim Abschnitt As String = IniStream.ReadLine
+        Dim AbschnittLaenge As Integer
         Dim IniKategorieText As String
-        Dim SchleifenZahlString As String, IniKategorieSchleife As String, WiederstandsKategorie As String
+        Dim SchleifenZahlString As String, IniKategorieSchleife As String, GelesenerName As String
         Dim Eintrag As String
 
         Dim WertStelle As Integer
         Dim IniGanz As String
 
 
-        Dummy = Replace(Dummy, "[", "")
-        Dummy = Replace(Dummy, "]", "")
+        Abschnitt = Replace(Abschnitt, "[", "")
+        Abschnitt = Replace(Abschnitt, "]", "")
 
         IniStream.Close()
         IniStream.Dispose()
-        Schleifenzahl = Dummy.Length
-        Dummy = Left(Dummy, Schleifenzahl - 2)
+        AbschnittLaenge = Abschnitt.Length
+        Abschnitt = Left(Abschnitt, AbschnittLaenge - 2)
         NeueDatei = ""
 
         IniGanz = New String(Chr(32), 1024)
@@ -232,11 +232,11 @@ Partial Public Class IniFileAccess
         ' checked. If all 30 have one, nothing is written and "" is returned.
         For i As Integer = 1 To 30 Step 1
             SchleifenZahlString = Format(i, "00")
-            IniKategorieSchleife = Dummy & SchleifenZahlString
+            IniKategorieSchleife = Abschnitt & SchleifenZahlString
             IniKategorieText = "Name_GER"
             WertStelle = GetPrivateProfileString(IniKategorieSchleife, IniKategorieText, Nothing, IniGanz, IniGanz.Length, INF_DateiPfad)
-            WiederstandsKategorie = Left(IniGanz, WertStelle)
-            If WiederstandsKategorie = "" Then
+            GelesenerName = Left(IniGanz, WertStelle)
+            If GelesenerName = "" Then
 
 
                 IniKategorieText = "Name_ENG"
@@ -315,9 +315,9 @@ Partial Public Class IniFileAccess
         Dim Rueckgabe = New List(Of String)
         ' A missing file gives an empty list.
         If File.Exists(Suchpfad) Then
-            Dim ListString As Integer
-            ListString = 3000
-            Dim LeseBereich(ListString) As String
+            Dim MaxEintraege As Integer
+            MaxEintraege = 3000
+            Dim LeseBereich(MaxEintraege) As String
             Dim wertstelle As Integer
             Dim Datei As String
             Datei = ""
@@ -325,16 +325,16 @@ Partial Public Class IniFileAccess
 
             Dim IniStream As StreamReader = New StreamReader(Suchpfad)
 
-            Dim Dummy As String
+            Dim Zeile As String
             Dim ListKategorie As List(Of String) = New List(Of String)
             While IniStream.Peek >= 0
-                Dummy = IniStream.ReadLine
+                Zeile = IniStream.ReadLine
                 ' The match is case-sensitive and needs the bracket at the very start of the line.
                 ' Every section starting with "Cate" is collected.
-                If Dummy.StartsWith("[Cate") Then
-                    Dummy = Dummy.Replace("[", "")
-                    Dummy = Dummy.Replace("]", "")
-                    ListKategorie.Add(Dummy)
+                If Zeile.StartsWith("[Cate") Then
+                    Zeile = Zeile.Replace("[", "")
+                    Zeile = Zeile.Replace("]", "")
+                    ListKategorie.Add(Zeile)
                 End If
             End While
             IniStream.Close()
@@ -378,7 +378,7 @@ Partial Public Class IniFileAccess
                 Datei = ""
                 ' Keys have four digits, File0001 to File3000. Reading stops at the first key that
                 ' is missing or empty, so entries after a gap are not returned.
-                For ioffset3 As Integer = 1 To ListString Step 1
+                For ioffset3 As Integer = 1 To MaxEintraege Step 1
                     'Hier bekommt Datei die laufende Nummer
                     Datei = Format(ioffset3, "0000")
                     Dim DateiSchleife As String
@@ -476,20 +476,20 @@ Partial Public Class IniFileAccess
         IniGanz = New String(Chr(32), 1024)
         WertStelle = 0
         Dim IniStream As StreamReader = New StreamReader(Suchpfad)
-        Dim Dummy As String = IniStream.ReadLine
+        Dim Abschnitt As String = IniStream.ReadLine
         IniStream.Close()
         IniStream.Dispose()
-        Dummy = Replace(Dummy, "[", "")
-        Dummy = Replace(Dummy, "]", "")
+        Abschnitt = Replace(Abschnitt, "[", "")
+        Abschnitt = Replace(Abschnitt, "]", "")
         ' Here three characters are cut and sections use three digits. Example: "Kon_001" gives
         ' "Kon_", and sections "Kon_001", "Kon_002" and so on are read. From 1000 on, the number
         ' has four digits. Reading stops at the first section without a Name.
-        Dummy = Left(Dummy, Dummy.Length - 3)
+        Abschnitt = Left(Abschnitt, Abschnitt.Length - 3)
         Dim SchleifenZahlString As String, IniKategorieSchleife As String
 
         For i As Integer = 1 To 3000 Step 1
             SchleifenZahlString = Format(i, "000")
-            IniKategorieSchleife = Dummy & SchleifenZahlString
+            IniKategorieSchleife = Abschnitt & SchleifenZahlString
             WertStelle = GetPrivateProfileString(IniKategorieSchleife, "Name", Nothing, IniGanz, IniGanz.Length, Suchpfad)
 
             If WertStelle > 0 Then
@@ -503,9 +503,9 @@ Partial Public Class IniFileAccess
     End Function
 
     Public Function ScanPath(ByVal SuchDatei As String, ByVal Ueberschrift As String) As List(Of String)
-        Dim ListString As Integer
+        Dim AnzahlScanPfade As Integer
         Dim Listus As List(Of String) = New List(Of String)
-        ListString = 20
+        AnzahlScanPfade = 20
         Dim WertStelle As Integer
         Dim IniGanz As String
         Dim IniKategorie As String
@@ -531,7 +531,7 @@ Partial Public Class IniFileAccess
 
         ' Always 23 items: Name_GER, FilterSection and Types, then ScanPath1 to ScanPath20 at
         ' indexes 3 to 22, with "" where absent.
-        For i As Integer = 1 To 20 Step 1
+        For i As Integer = 1 To AnzahlScanPfade Step 1
             lpKeyName = "ScanPath" & i
 
             IniKategorieText = Nothing
@@ -551,11 +551,11 @@ Partial Public Class IniFileAccess
         Dim lpKeyName As String
         Dim ZeichenKette As String
         Dim Trenner As String
-        Dim ZahlString As String
+        Dim SprachZusatz As String
         Trenner = "-#-"
         lpKeyName = ""
         ZeichenKette = "MovAxis"
-        ZahlString = "_GER"
+        SprachZusatz = "_GER"
         Dim IniGanz As String
         Dim WertStelle As Integer
         IniGanz = New String(Chr(32), 1024)
@@ -564,12 +564,12 @@ Partial Public Class IniFileAccess
         ' Only present, non-empty axes are returned, each as number, "-#-", text, so gaps in the
         ' numbering survive. Example: MovAxis3_GER = "Turm" gives "3-#-Turm".
         For i = 1 To 100
-            lpKeyName = ZeichenKette & i & ZahlString
+            lpKeyName = ZeichenKette & i & SprachZusatz
             WertStelle = GetPrivateProfileString("FileInfo", lpKeyName, Nothing, IniGanz, IniGanz.Length, Suchpfad)
             If WertStelle > 0 Then
-                Dim Kuh As String
-                Kuh = Left(IniGanz, WertStelle)
-                Listus.Add(i & "-#-" & Kuh)
+                Dim Achsname As String
+                Achsname = Left(IniGanz, WertStelle)
+                Listus.Add(i & Trenner & Achsname)
 
             End If
         Next
