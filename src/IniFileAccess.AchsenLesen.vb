@@ -8,7 +8,6 @@ Partial Public Class IniFileAccess
     ''' called.
     ''' </summary>
     Public Function Achsen_Lesen(ByVal Woher As Object, ByVal Dateiname As String, ByVal Was As String, ByVal Pruefen As Boolean) As List(Of String)
-        Dim KVP As String = ""
 
         Achsen_Lesen = New List(Of String)
         Dim _Value As String
@@ -80,7 +79,6 @@ Partial Public Class IniFileAccess
                     __Lodsection100 = 0
                 End If
 
-                KVP = _AnzahlLod & "-#-" & __Lodsection10 & "-#-" & __Lodsection30 & "-#-" & __Lodsection50 & "-#-" & __Lodsection100 & "-#-" & jederanderer
 
                 ' The list holds strings, so numbers are stored as text and Booleans as "True" or
                 ' "False".
@@ -99,7 +97,6 @@ Partial Public Class IniFileAccess
 
                 Dim res As Boolean
                 res = Woher.GetUserTextureInfo(_dynlight, _usercolors1, _usercolors2)
-                KVP = _dynlight & "-#-" & _usercolors1 & "-#-" & _usercolors2
                 Achsen_Lesen.Add(_dynlight)
                 Achsen_Lesen.Add(_usercolors1)
                 Achsen_Lesen.Add(_usercolors2)
@@ -113,26 +110,22 @@ Partial Public Class IniFileAccess
             If Was.Contains("Rauch") Then
                 Dim _value_bol As Boolean
                 _value_bol = Woher.IsSmoke()
-                KVP = _value_bol
                 Achsen_Lesen.Add(_value_bol)
             End If
             If Was.Contains("Staub") Then
                 Dim _value_bol As Boolean
                 _value_bol = Woher.IsDust()
-                KVP = _value_bol
                 Achsen_Lesen.Add(_value_bol)
             End If
             If Was.Contains("Feuer") Then
                 Dim _value_bol As Boolean
                 _value_bol = Woher.IsFire()
-                KVP = _value_bol
                 Achsen_Lesen.Add(_value_bol)
             End If
             If Was.Contains("Sound") Then
                 Dim _start1, _start2, _end1, _end2 As Boolean
                 Dim res As Boolean
                 res = Woher.IsSound(_start1, _end1, _start2, _end2)
-                KVP = _start1 & "-#-" & _end1 & "-#-" & _start2 & "-#-" & _end2
                 Achsen_Lesen.Add(_start1)
                 Achsen_Lesen.Add(_end1)
                 Achsen_Lesen.Add(_start2)

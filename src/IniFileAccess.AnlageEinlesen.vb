@@ -11,10 +11,6 @@ Partial Public Class IniFileAccess
         Dim Maxi4 As Integer
         Dim Maxi5 As Integer
         Dim Maxi6 As Integer
-        Dim Maxi7 As Integer
-        Dim Maxi8 As Integer
-        Dim Test As String
-        If ID = 2 Then Test = ""
 
         Dim Doc As XElement
         Doc = XElement.Load(AnlagenName)

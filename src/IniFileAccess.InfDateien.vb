@@ -42,7 +42,6 @@ Partial Public Class IniFileAccess
         Dim Entry, EntryName As String
         Dim Key As String
         Dim result As String
-        Dim Eintrag As String
         Dim Nummer As Integer
 
         Dim Rückgabe As String = New String(" "c, 1024)
@@ -152,7 +151,6 @@ Partial Public Class IniFileAccess
 
     End Function
     Sub INF_Schreiben_Einzeln_Wert(ByVal SuchPfad As String, ByVal Key_Name As String, Eintrag_Name As String, ByVal Eintrag_Wert As String, ByVal Zahl As Boolean)
-        Dim Lesen As String = ""
         Dim Text As String
 
         ' Text values are wrapped in double quotes so leading or trailing blanks survive.
@@ -220,7 +218,6 @@ Partial Public Class IniFileAccess
     Function EEP_Check(ByVal Version As Integer) As Boolean
         Dim processes As Process() = Process.GetProcesses()
 
-        Dim vergl As String
         Dim EEP As Boolean = False
         For Each p As Process In processes
             If Not System.Environment.Is64BitOperatingSystem Then
@@ -299,10 +296,7 @@ Partial Public Class IniFileAccess
     End Sub
     Function IniModellSchreiben_Beschreibung(ByVal INF_DateiPfad As String, Inhalt As String)
 
-        Dim l1 As String = New String(" "c, 1024)
-        Dim i As Integer
 
-        i = 0
         Dim t As String
         INF_DateiPfad = Replace(UCase(INF_DateiPfad), ".3DM", ".INI")
         'Description_GER
@@ -314,8 +308,6 @@ Partial Public Class IniFileAccess
     End Function
     Function INF_Icon_Lesen(ByVal Suchpfad As String, UeberschriftEintrag As String) As String
         Dim ergvorher As String = ""
-        Dim Ueberschrift As String = "-#-"
-        Dim Ergnachher As String = ""
         Dim Datei As StreamReader
         Dim Erg As String
         ' For a path ending in CDIn or CDOut that is not an existing file, that marker is
@@ -324,10 +316,8 @@ Partial Public Class IniFileAccess
         If Suchpfad.EndsWith("CDIn") Then ergvorher = "CDIn"
         If Suchpfad.EndsWith("CDOut") Then ergvorher = "CDOut"
         Dim Returnwert As Integer
-        Dim UeberschriftX As Boolean
 
         If System.IO.File.Exists(Suchpfad) Then
-            Dim myArray(30) As String
             Dim Eingabe As String = ""
             Datei = New StreamReader(Suchpfad)
 
@@ -437,7 +427,6 @@ Partial Public Class IniFileAccess
         If Suchpfad.EndsWith("CDOut") Then Erg.Add("CDOut")
         If System.IO.File.Exists(Suchpfad) Then
 
-            Dim Index As String = ""
             Dim Datei As StreamReader = New StreamReader(Suchpfad)
 
             Abschnitt = Replace(Datei.ReadLine(), "[", "")         ' [Daten]     
@@ -515,7 +504,6 @@ Partial Public Class IniFileAccess
         If Suchpfad.EndsWith("CDOut") Then Erg.Add("CDOut")
         If System.IO.File.Exists(Suchpfad) Then
 
-            Dim Index As String = ""
             Dim Datei As StreamReader = New StreamReader(Suchpfad)
 
             Abschnitt = Replace(Datei.ReadLine(), "[", "")         ' [Daten]     
@@ -599,12 +587,9 @@ Partial Public Class IniFileAccess
         If System.IO.File.Exists(Suchpfad) Then
 
             If Header = True Then
-                Dim Index As String = ""
                 Dim Datei As StreamReader = New StreamReader(Suchpfad)
-                Dim DummyArray As String()
                 Abschnitt = Replace(Datei.ReadLine(), "[", "")         ' [Daten]     
                 Abschnitt = Replace(Abschnitt, "]", "")
-                DummyArray = Split(Abschnitt, "_")
 
                 Datei.Close()
                 Datei.Dispose()

@@ -172,7 +172,7 @@ Partial Public Class IniFileAccess
         IniSchreibkategorie = Replace(INF_Datei, ".inf", "") & "_00"
 
         IniKategorieText = "Icon"
-        KategorieWert = CStr(3)
+        KategorieWert = "3"
         WritePrivateProfileString(IniSchreibkategorie, IniKategorieText, KategorieWert, INF_DateiPfad)
 
     End Sub
@@ -294,7 +294,7 @@ Partial Public Class IniFileAccess
                     WritePrivateProfileString(IniKategorieSchleife, IniKategorieText, ScanPath6, INF_DateiPfad)
                 End If
                 IniKategorieText = "Types"
-                Eintrag = CStr(24)
+                Eintrag = "24"
                 WritePrivateProfileString(IniKategorieSchleife, IniKategorieText, Eintrag, INF_DateiPfad)
                 ' Leaves after the first free slot, so each call creates at most one subsection.
                 Exit For
@@ -317,7 +317,6 @@ Partial Public Class IniFileAccess
         If File.Exists(Suchpfad) Then
             Dim MaxEintraege As Integer
             MaxEintraege = 3000
-            Dim LeseBereich(MaxEintraege) As String
             Dim wertstelle As Integer
             Dim Datei As String
             Datei = ""

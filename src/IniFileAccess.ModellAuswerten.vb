@@ -32,8 +32,6 @@ Partial Public Class IniFileAccess
     ''' </summary>
     Public Function Modell_Auswerten_Alt(Woher As Object, Dateiname As String, WarteZeit As Int32) As Object
         Dim ModellDaten As New Daten_Modell
-        Dim cabs As Boolean, lights As Boolean
-        Dim smks As Boolean, dsts As Boolean, fires As Boolean
         Dim bel As Boolean, entl As Boolean, geh As Boolean, zugl As Boolean
         Dim UTex1 As Boolean, UTex2 As Boolean, UTex3 As Boolean
         Dim sndAx As Boolean, sndVeh As Boolean, sndDeb As Boolean, sndWat As Boolean
@@ -85,16 +83,11 @@ Partial Public Class IniFileAccess
         Loop While TrackIDGet <= -1 And Versuche < 1000
 
         System.Threading.Thread.Sleep(100)
-        cabs = Woher.IsCabin ' Ist es ein Fahrzeug?
-        ModellDaten.isCabin = cabs
-        smks = Woher.IsSmoke ' Hat es Rauch?
-        ModellDaten.isSmoke = smks
-        dsts = Woher.IsDust   ' Hat es Staub?
-        ModellDaten.isDust = dsts
-        fires = Woher.IsFire   ' Hat es FEUER?
-        ModellDaten.isFire = fires
-        lights = Woher.IsImmoLight ' Hat es Licht?
-        ModellDaten.isLight = lights
+        ModellDaten.isCabin = Woher.IsCabin ' Ist es ein Fahrzeug?
+        ModellDaten.isSmoke = Woher.IsSmoke ' Hat es Rauch?
+        ModellDaten.isDust = Woher.IsDust   ' Hat es Staub?
+        ModellDaten.isFire = Woher.IsFire   ' Hat es FEUER?
+        ModellDaten.isLight = Woher.IsImmoLight ' Hat es Licht?
         ModelGeladen = Woher.IsVehicleLoad(bel, geh)
         ModellDaten.isBeladbar = bel
         ModellDaten.isBefahrbar = geh
@@ -219,13 +212,9 @@ Partial Public Class IniFileAccess
         IstEEPgestartet = False
         ' Laufende Prozesse abrufen und in ProzessListe hinzufügen
         processList = System.Diagnostics.Process.GetProcesses()
-        Dim i As Integer
         Dim process As Process
-        Dim msg As String ' Variable zum Speichern
         If _EEPVersion = 100 Then _EEPVersion = 10
-        i = 0
         For Each process In processList
-            If i = 93 Then msg = "" 'Message Zeile zum Debuggen
             If UCase(process.ProcessName) = "EEP" + CStr(_EEPVersion) Or
                UCase(process.ProcessName) = "EEP" + CStr(_EEPVersion) + "_DEV" Or
                UCase(process.ProcessName) = "EEP" + CStr(_EEPVersion) + "X64" Or
@@ -234,7 +223,6 @@ Partial Public Class IniFileAccess
                 IstEEPgestartet = True
                 Exit For
             End If
-            i += 1
         Next
 
     End Function

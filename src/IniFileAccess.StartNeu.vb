@@ -24,12 +24,10 @@ Partial Public Class IniFileAccess
         If Version = 7 Then
             x.EEPVersion = 7
             Try
-                Dim CustomValueCount As UInteger = 0
 
                 Dim RegistryKey_lm As RegistryKey = Nothing
                 Dim RegistryKey_hkcu As RegistryKey = Nothing
                 Dim RegistryKey_EEP7C As RegistryKey = Nothing
-                Dim RegistryKey_EEP7L As RegistryKey = Nothing
 
                 ' On a 64-bit system the 64-bit view is opened so that the bitness of this process
                 ' does not redirect SOFTWARE. The Wow6432Node path below then reaches entries
@@ -94,12 +92,10 @@ Partial Public Class IniFileAccess
         If Version = 8 Then
             x.EEPVersion = 8
             Try
-                Dim CustomValueCount As UInteger = 0
 
                 Dim RegistryKey_lm As RegistryKey = Nothing
                 Dim RegistryKey_hkcu As RegistryKey = Nothing
                 Dim RegistryKey_EEP8C As RegistryKey = Nothing
-                Dim RegistryKey_EEP8L As RegistryKey = Nothing
 
                 If Environment.Is64BitOperatingSystem Then
                     RegistryKey_lm = RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, RegistryView.Registry64)
@@ -146,12 +142,10 @@ Partial Public Class IniFileAccess
         If Version = 9 Then
             x.EEPVersion = 9
             Try
-                Dim CustomValueCount As UInteger = 0
 
                 Dim RegistryKey_lm As RegistryKey = Nothing
                 Dim RegistryKey_hkcu As RegistryKey = Nothing
                 Dim RegistryKey_EEP9C As RegistryKey = Nothing
-                Dim RegistryKey_EEP9L As RegistryKey = Nothing
 
                 If Environment.Is64BitOperatingSystem Then
                     RegistryKey_lm = RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, RegistryView.Registry64)
@@ -197,12 +191,10 @@ Partial Public Class IniFileAccess
         If Version = 10 Then
             x.EEPVersion = 10
             Try
-                Dim CustomValueCount As UInteger = 0
 
                 Dim RegistryKey_lm As RegistryKey = Nothing
                 Dim RegistryKey_hkcu As RegistryKey = Nothing
                 Dim RegistryKey_EEP10C As RegistryKey = Nothing
-                Dim RegistryKey_EEP10L As RegistryKey = Nothing
 
                 If Environment.Is64BitOperatingSystem Then
                     RegistryKey_lm = RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, RegistryView.Registry64)
@@ -248,7 +240,6 @@ Partial Public Class IniFileAccess
         If Version = 11 Then
             x.EEPVersion = 11
             Try
-                Dim CustomValueCount As UInteger = 0
 
                 Dim RegistryKey_lm As RegistryKey = Nothing
                 Dim RegistryKey_hkcu As RegistryKey = Nothing
@@ -318,7 +309,6 @@ Partial Public Class IniFileAccess
         If Version = 12 Then
             x.EEPVersion = 12
             Try
-                Dim CustomValueCount As UInteger = 0
 
                 Dim RegistryKey_lm As RegistryKey = Nothing
                 Dim RegistryKey_hkcu As RegistryKey = Nothing
@@ -380,7 +370,6 @@ Partial Public Class IniFileAccess
         If Version = 13 Then
             x.EEPVersion = 13
             Try
-                Dim CustomValueCount As UInteger = 0
 
                 Dim RegistryKey_lm As RegistryKey = Nothing
                 Dim RegistryKey_hkcu As RegistryKey = Nothing

@@ -309,10 +309,8 @@ Partial Public Class IniFileAccess
         End If
 
         If Version = 11 Then
-            Dim RegLokal, RegBenutzer As RegistryKey
             Dim CtrlWin As UInteger
             Dim LastAnlage, EepPfad, ResPfad, ScanWert As String
-            Dim tmpReg, tmpReg1 As RegistryKey
             Dim VersNr As UInteger
             Dim VersText, tmpName As String
 
@@ -323,10 +321,6 @@ Partial Public Class IniFileAccess
             ScanWert = ""
             LastAnlage = ""
             VersText = ""
-            RegLokal = Nothing
-            RegBenutzer = Nothing
-            tmpReg = Nothing
-            tmpReg1 = Nothing
 
             ' These views replace the ones opened at the top, so for versions 11 to 14 HKEY_USERS
             ' also follows the OS bitness.
@@ -393,10 +387,8 @@ Partial Public Class IniFileAccess
         End If
         If Version = 12 Then
             Try
-                Dim RegLokal, RegBenutzer As RegistryKey
                 Dim CtrlWin As UInteger
                 Dim LastAnlage, EepPfad, ResPfad, ScanWert As String
-                Dim tmpReg, tmpReg1 As RegistryKey
                 Dim VersNr As UInteger
                 Dim VersText, tmpName As String
 
@@ -407,10 +399,6 @@ Partial Public Class IniFileAccess
                 ScanWert = ""
                 LastAnlage = ""
                 VersText = ""
-                RegLokal = Nothing
-                RegBenutzer = Nothing
-                tmpReg = Nothing
-                tmpReg1 = Nothing
 
                 If Environment.Is64BitOperatingSystem Then
                     EepRib = Microsoft.Win32.RegistryKey.OpenBaseKey(Microsoft.Win32.RegistryHive.LocalMachine, Microsoft.Win32.RegistryView.Registry64)
@@ -464,10 +452,8 @@ Partial Public Class IniFileAccess
         End If
         If Version = 13 Then
             Try
-                Dim RegLokal, RegBenutzer As RegistryKey
                 Dim CtrlWin As UInteger
                 Dim LastAnlage, EepPfad, ResPfad, ScanWert As String
-                Dim tmpReg, tmpReg1 As RegistryKey
                 Dim VersNr As UInteger
                 Dim VersText, tmpName As String
 
@@ -478,10 +464,6 @@ Partial Public Class IniFileAccess
                 ScanWert = ""
                 LastAnlage = ""
                 VersText = ""
-                RegLokal = Nothing
-                RegBenutzer = Nothing
-                tmpReg = Nothing
-                tmpReg1 = Nothing
 
                 If Environment.Is64BitOperatingSystem Then
                     EepRib = Microsoft.Win32.RegistryKey.OpenBaseKey(Microsoft.Win32.RegistryHive.LocalMachine, Microsoft.Win32.RegistryView.Registry64)
@@ -532,10 +514,8 @@ Partial Public Class IniFileAccess
 
         If Version = 14 Then
             Try
-                Dim RegLokal, RegBenutzer As RegistryKey
                 Dim CtrlWin As UInteger
                 Dim LastAnlage, EepPfad, ResPfad, ScanWert As String
-                Dim tmpReg, tmpReg1 As RegistryKey
                 Dim VersNr As UInteger
                 Dim VersText, tmpName As String
 
@@ -546,10 +526,6 @@ Partial Public Class IniFileAccess
                 ScanWert = ""
                 LastAnlage = ""
                 VersText = ""
-                RegLokal = Nothing
-                RegBenutzer = Nothing
-                tmpReg = Nothing
-                tmpReg1 = Nothing
 
                 If Environment.Is64BitOperatingSystem Then
                     EepRib = Microsoft.Win32.RegistryKey.OpenBaseKey(Microsoft.Win32.RegistryHive.LocalMachine, Microsoft.Win32.RegistryView.Registry64)

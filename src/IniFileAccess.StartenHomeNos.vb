@@ -13,11 +13,9 @@ Partial Public Class IniFileAccess
 
         ' Category1 is reused by both attempts of a version, so after a failed second OpenSubKey
         ' it holds Nothing rather than the key from the first attempt.
-        Dim Category, Category_Main, Category1, Category2 As RegistryKey
-        Category = Nothing
+        Dim Category_Main, Category1 As RegistryKey
         Category_Main = Nothing
         Category1 = Nothing
-        Category2 = Nothing
 
 
         ' On a 64-bit Windows the 64-bit registry view is opened explicitly, so the lookup does
@@ -29,12 +27,10 @@ Partial Public Class IniFileAccess
         ' Begin NOS 8
         If BetriebsType = True Then
             Category_Main = Microsoft.Win32.RegistryKey.OpenBaseKey(Microsoft.Win32.RegistryHive.LocalMachine, Microsoft.Win32.RegistryView.Registry64)
-            Category = Microsoft.Win32.RegistryKey.OpenBaseKey(Microsoft.Win32.RegistryHive.Users, Microsoft.Win32.RegistryView.Registry64)
         Else
             ' On a 32-bit Windows there is no Wow6432Node branch, so for each version only the
             ' second attempt can find the key.
             Category_Main = Microsoft.Win32.RegistryKey.OpenBaseKey(Microsoft.Win32.RegistryHive.LocalMachine, Microsoft.Win32.RegistryView.Registry32)
-            Category = Microsoft.Win32.RegistryKey.OpenBaseKey(Microsoft.Win32.RegistryHive.Users, Microsoft.Win32.RegistryView.Registry32)
         End If
 
         ' Versions 8 to 10 are read from HKEY_LOCAL_MACHINE. A Version outside 8 to 14 matches no
