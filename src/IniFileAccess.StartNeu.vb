@@ -26,7 +26,7 @@ Partial Public Class IniFileAccess
             Try
 
                 Dim RegistryKey_lm As RegistryKey = Nothing
-                Dim RegistryKey_hkcu As RegistryKey = Nothing
+                Dim RegistryKey_users As RegistryKey = Nothing
                 Dim RegistryKey_EEP7C As RegistryKey = Nothing
 
                 ' On a 64-bit system the 64-bit view is opened so that the bitness of this process
@@ -34,10 +34,10 @@ Partial Public Class IniFileAccess
                 ' written by 32-bit installers.
                 If Environment.Is64BitOperatingSystem Then
                     RegistryKey_lm = RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, RegistryView.Registry64)
-                    RegistryKey_hkcu = RegistryKey.OpenBaseKey(RegistryHive.Users, RegistryView.Registry64)
+                    RegistryKey_users = RegistryKey.OpenBaseKey(RegistryHive.Users, RegistryView.Registry64)
                 Else
                     RegistryKey_lm = RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, RegistryView.Registry32)
-                    RegistryKey_hkcu = RegistryKey.OpenBaseKey(RegistryHive.Users, RegistryView.Registry32)
+                    RegistryKey_users = RegistryKey.OpenBaseKey(RegistryHive.Users, RegistryView.Registry32)
                 End If
 
                 ' Every failure inside this Try, including a missing key, is caught here, so the
@@ -94,15 +94,15 @@ Partial Public Class IniFileAccess
             Try
 
                 Dim RegistryKey_lm As RegistryKey = Nothing
-                Dim RegistryKey_hkcu As RegistryKey = Nothing
+                Dim RegistryKey_users As RegistryKey = Nothing
                 Dim RegistryKey_EEP8C As RegistryKey = Nothing
 
                 If Environment.Is64BitOperatingSystem Then
                     RegistryKey_lm = RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, RegistryView.Registry64)
-                    RegistryKey_hkcu = RegistryKey.OpenBaseKey(RegistryHive.Users, RegistryView.Registry64)
+                    RegistryKey_users = RegistryKey.OpenBaseKey(RegistryHive.Users, RegistryView.Registry64)
                 Else
                     RegistryKey_lm = RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, RegistryView.Registry32)
-                    RegistryKey_hkcu = RegistryKey.OpenBaseKey(RegistryHive.Users, RegistryView.Registry32)
+                    RegistryKey_users = RegistryKey.OpenBaseKey(RegistryHive.Users, RegistryView.Registry32)
                 End If
 
                 ' Same two-step lookup and partial-failure behaviour as the version 7 block.
@@ -144,15 +144,15 @@ Partial Public Class IniFileAccess
             Try
 
                 Dim RegistryKey_lm As RegistryKey = Nothing
-                Dim RegistryKey_hkcu As RegistryKey = Nothing
+                Dim RegistryKey_users As RegistryKey = Nothing
                 Dim RegistryKey_EEP9C As RegistryKey = Nothing
 
                 If Environment.Is64BitOperatingSystem Then
                     RegistryKey_lm = RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, RegistryView.Registry64)
-                    RegistryKey_hkcu = RegistryKey.OpenBaseKey(RegistryHive.Users, RegistryView.Registry64)
+                    RegistryKey_users = RegistryKey.OpenBaseKey(RegistryHive.Users, RegistryView.Registry64)
                 Else
                     RegistryKey_lm = RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, RegistryView.Registry32)
-                    RegistryKey_hkcu = RegistryKey.OpenBaseKey(RegistryHive.Users, RegistryView.Registry32)
+                    RegistryKey_users = RegistryKey.OpenBaseKey(RegistryHive.Users, RegistryView.Registry32)
                 End If
 
                 ' Same two-step lookup and partial-failure behaviour as the version 7 block.
@@ -193,15 +193,15 @@ Partial Public Class IniFileAccess
             Try
 
                 Dim RegistryKey_lm As RegistryKey = Nothing
-                Dim RegistryKey_hkcu As RegistryKey = Nothing
+                Dim RegistryKey_users As RegistryKey = Nothing
                 Dim RegistryKey_EEP10C As RegistryKey = Nothing
 
                 If Environment.Is64BitOperatingSystem Then
                     RegistryKey_lm = RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, RegistryView.Registry64)
-                    RegistryKey_hkcu = RegistryKey.OpenBaseKey(RegistryHive.Users, RegistryView.Registry64)
+                    RegistryKey_users = RegistryKey.OpenBaseKey(RegistryHive.Users, RegistryView.Registry64)
                 Else
                     RegistryKey_lm = RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, RegistryView.Registry32)
-                    RegistryKey_hkcu = RegistryKey.OpenBaseKey(RegistryHive.Users, RegistryView.Registry32)
+                    RegistryKey_users = RegistryKey.OpenBaseKey(RegistryHive.Users, RegistryView.Registry32)
                 End If
 
                 ' Same two-step lookup and partial-failure behaviour as the version 7 block.
@@ -242,16 +242,16 @@ Partial Public Class IniFileAccess
             Try
 
                 Dim RegistryKey_lm As RegistryKey = Nothing
-                Dim RegistryKey_hkcu As RegistryKey = Nothing
+                Dim RegistryKey_users As RegistryKey = Nothing
                 Dim RegistryKey_EEP11C As RegistryKey = Nothing
                 Dim RegistryKey_EEP11L As RegistryKey = Nothing
 
                 If Environment.Is64BitOperatingSystem Then
                     RegistryKey_lm = RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, RegistryView.Registry64)
-                    RegistryKey_hkcu = RegistryKey.OpenBaseKey(RegistryHive.Users, RegistryView.Registry64)
+                    RegistryKey_users = RegistryKey.OpenBaseKey(RegistryHive.Users, RegistryView.Registry64)
                 Else
                     RegistryKey_lm = RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, RegistryView.Registry32)
-                    RegistryKey_hkcu = RegistryKey.OpenBaseKey(RegistryHive.Users, RegistryView.Registry32)
+                    RegistryKey_users = RegistryKey.OpenBaseKey(RegistryHive.Users, RegistryView.Registry32)
                 End If
 
                 ' From version 11 on, only Directory comes from the machine key. The order rule
@@ -268,19 +268,19 @@ Partial Public Class IniFileAccess
                     x.VersionVorhanden = True
                 Catch
                 End Try
-                Dim EEPPath As String = ""
+                Dim SchluesselName As String = ""
 
                 ' HKEY_USERS is read here, not HKEY_CURRENT_USER. Each loaded profile is tried in
                 ' enumeration order, and the first one holding the key supplies the settings,
                 ' which may belong to a user other than the one running this code.
-                For Each name As String In RegistryKey_hkcu.GetSubKeyNames
+                For Each name As String In RegistryKey_users.GetSubKeyNames
 
                     Try
                         ' OpenSubKey returns Nothing for a profile without the key, so reading
                         ' Name throws and the loop moves on. An access error on another user's
                         ' hive is swallowed the same way.
-                        RegistryKey_EEP11L = RegistryKey_hkcu.OpenSubKey(name & "\Software\Trend\EEP 11.00\EEXP", False)
-                        EEPPath = RegistryKey_EEP11L.Name
+                        RegistryKey_EEP11L = RegistryKey_users.OpenSubKey(name & "\Software\Trend\EEP 11.00\EEXP", False)
+                        SchluesselName = RegistryKey_EEP11L.Name
                         Exit For
                     Catch ex As Exception
                     End Try
@@ -311,16 +311,16 @@ Partial Public Class IniFileAccess
             Try
 
                 Dim RegistryKey_lm As RegistryKey = Nothing
-                Dim RegistryKey_hkcu As RegistryKey = Nothing
+                Dim RegistryKey_users As RegistryKey = Nothing
                 Dim RegistryKey_EEP12C As RegistryKey = Nothing
                 Dim RegistryKey_EEP12L As RegistryKey = Nothing
 
                 If Environment.Is64BitOperatingSystem Then
                     RegistryKey_lm = RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, RegistryView.Registry64)
-                    RegistryKey_hkcu = RegistryKey.OpenBaseKey(RegistryHive.Users, RegistryView.Registry64)
+                    RegistryKey_users = RegistryKey.OpenBaseKey(RegistryHive.Users, RegistryView.Registry64)
                 Else
                     RegistryKey_lm = RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, RegistryView.Registry32)
-                    RegistryKey_hkcu = RegistryKey.OpenBaseKey(RegistryHive.Users, RegistryView.Registry32)
+                    RegistryKey_users = RegistryKey.OpenBaseKey(RegistryHive.Users, RegistryView.Registry32)
                 End If
 
                 ' Same machine-key lookup as version 11; the remaining settings come from the user
@@ -337,12 +337,12 @@ Partial Public Class IniFileAccess
                     x.VersionVorhanden = True
                 Catch
                 End Try
-                Dim EEPPath As String = ""
-                For Each name As String In RegistryKey_hkcu.GetSubKeyNames
+                Dim SchluesselName As String = ""
+                For Each name As String In RegistryKey_users.GetSubKeyNames
 
                     Try
-                        RegistryKey_EEP12L = RegistryKey_hkcu.OpenSubKey(name & "\Software\Trend\EEP 12.00\EEXP", False)
-                        EEPPath = RegistryKey_EEP12L.Name
+                        RegistryKey_EEP12L = RegistryKey_users.OpenSubKey(name & "\Software\Trend\EEP 12.00\EEXP", False)
+                        SchluesselName = RegistryKey_EEP12L.Name
                         Exit For
                     Catch ex As Exception
                     End Try
@@ -372,16 +372,16 @@ Partial Public Class IniFileAccess
             Try
 
                 Dim RegistryKey_lm As RegistryKey = Nothing
-                Dim RegistryKey_hkcu As RegistryKey = Nothing
+                Dim RegistryKey_users As RegistryKey = Nothing
                 Dim RegistryKey_EEP13C As RegistryKey = Nothing
                 Dim RegistryKey_EEP13L As RegistryKey = Nothing
 
                 If Environment.Is64BitOperatingSystem Then
                     RegistryKey_lm = RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, RegistryView.Registry64)
-                    RegistryKey_hkcu = RegistryKey.OpenBaseKey(RegistryHive.Users, RegistryView.Registry64)
+                    RegistryKey_users = RegistryKey.OpenBaseKey(RegistryHive.Users, RegistryView.Registry64)
                 Else
                     RegistryKey_lm = RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, RegistryView.Registry32)
-                    RegistryKey_hkcu = RegistryKey.OpenBaseKey(RegistryHive.Users, RegistryView.Registry32)
+                    RegistryKey_users = RegistryKey.OpenBaseKey(RegistryHive.Users, RegistryView.Registry32)
                 End If
 
                 ' Same machine-key lookup as version 11; the remaining settings come from the user
@@ -398,12 +398,12 @@ Partial Public Class IniFileAccess
                     x.VersionVorhanden = True
                 Catch
                 End Try
-                Dim EEPPath As String = ""
-                For Each name As String In RegistryKey_hkcu.GetSubKeyNames
+                Dim SchluesselName As String = ""
+                For Each name As String In RegistryKey_users.GetSubKeyNames
 
                     Try
-                        RegistryKey_EEP13L = RegistryKey_hkcu.OpenSubKey(name & "\Software\Trend\EEP 13.00\EEXP", False)
-                        EEPPath = RegistryKey_EEP13L.Name
+                        RegistryKey_EEP13L = RegistryKey_users.OpenSubKey(name & "\Software\Trend\EEP 13.00\EEXP", False)
+                        SchluesselName = RegistryKey_EEP13L.Name
                         Exit For
                     Catch ex As Exception
                     End Try
